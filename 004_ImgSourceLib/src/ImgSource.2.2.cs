@@ -1,0 +1,459 @@
+using System;
+
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Runtime.InteropServices;
+
+namespace ImgSourceLib
+{
+    public partial class ImgSource
+    {
+        // -------------------------------
+        // Image Conversion and Transformation
+        // -------------------------------
+
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage")]
+        static extern bool IS40_DrawRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, Color[] pal);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage1Bit")]
+        static extern bool IS40_Draw1Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, Color[] clrTable);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage8Bit")]
+        static extern bool IS40_Draw8Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, Color[] clrTable);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawBitmap")]
+        static extern bool IS40_DrawHBITMAP(IntPtr hDC, IntPtr srcImgPtr, int xPos, int yPos, uint outWidth, uint outHeight, Color[] pal);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawBitmapCropped")]
+        static extern bool IS40_DrawHBITMAPCropped(IntPtr hDC, IntPtr srcImgPtr, int xPos, int yPos, uint srcXStart, uint srcYStart, uint outWidth, uint outHeight, Color[] pal);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawTransparentBitmap")]
+        static extern bool IS40_DrawTransparentBitmap(IntPtr hDC, IntPtr srcBmpPtr, int xPos, int yPos, uint clrTransparent);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawTransparentImage")]
+        static extern bool IS40_DrawTransparentRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, uint clrTransparent);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDrawRGB")]
+        static extern bool IS40_StretchDrawRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, uint outWidth, uint outHeight);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDraw1Bit")]
+        static extern bool IS40_StretchDraw1Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, uint outWidth, uint outHeight);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDraw8Bit")]
+        static extern bool IS40_StretchDraw8Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, uint outWidth, uint outHeight);
+
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawEllipseOn1Bit")]
+        static extern bool IS40_DrawEllipseOn1Bit(IntPtr img, uint width, uint height, uint inStride, uint color, ref Point center, uint horizRadius, uint vertRadius, bool fill, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawEllipseOnImage")]
+        static extern bool IS40_DrawEllipseOnImage(IntPtr img, uint width, uint height, uint bytesPP, uint inStride, uint color, ref Point p, uint horizRadius, uint vertRadius, bool fill, double opacity, RGBQuad[] pal, uint palSize, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawLineOn1Bit")]
+        static extern bool IS40_DrawLineOn1Bit(IntPtr img, uint width, uint height, uint inStride, uint color, ref Point start, ref Point end, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawLineOnImage")]
+        static extern bool IS40_DrawLineOnImage(IntPtr img, uint width, uint height, uint bytesPP, uint inStride, uint color, ref Point start, ref Point end, uint flags);
+
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_AdjustGamma")]
+        static extern bool IS40_AdjustGamma(IntPtr hSrc, uint width, uint height, uint bitsPP, uint inStride, double gamma, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_AdjustBrightnessContrast")]
+        static extern bool IS40_AdjustBrightnessContrast(IntPtr hSrc, uint width, uint height, uint bitsPP, uint inStride, double brightness, double contrast, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyConvolutionFilterToImage")]
+        static extern bool IS40_ApplyConvolutionFilterToImage(IntPtr hSrc, uint width, uint height, uint bpp, uint inStride, IntPtr hDst, uint outStride, uint filterWidth, uint filterHeight, double[,] filter, double k, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyLUTAndCrossoverMatrixToRGB")]
+        static extern bool IS40_ApplyLUTAndCrossoverMatrixToRGB(IntPtr hSrc, uint width, uint height, uint inStride, byte[] LUT, double[,] cMatrix);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyLUTsToImage")]
+        static extern bool IS40_ApplyLUTsToImage(IntPtr hSrc, uint width, uint height, uint bpp, uint inStride, IntPtr LUT, uint flags);
+        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyMatrixToImage")]
+        static extern bool IS40_ApplyMatrixToImage(IntPtr hSrc, uint width, uint height, uint bytesPP, uint inStride, IntPtr hDst, uint outStride, uint DoFeedback, double feedback, double[] matrix, uint flags);
+
+        /// <summary>
+        /// The drawing routine is chosen by the source bit depth. Depths other than 1, 8 and 24 use
+        /// the RGBA path.
+        /// </summary>
+        public bool DrawImage(Graphics gr, Image srcImg, int xPos, int yPos, Color[] pal)
+        {
+            // The source is locked before the switch and stays locked until every branch has
+            // drawn.
+            BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
+                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
+            uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
+            bool bRet;
+            
+            // Only the width, height and palette of this clone are read. The pixels are read from
+            // srcData.
+            Image tmp = (Image)srcImg.Clone();
+
+            switch (bitsPP)
+            {
+                case 1:
+                    // For indexed images the image's own palette and the caller's pal are both
+                    // passed.
+                    bRet = IS40_Draw1Bit(gr.GetHdc(), srcData.Scan0,
+                                         (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                         tmp.Palette.Entries, xPos, yPos, pal);
+                    break;
+                case 8:
+                    bRet = IS40_Draw8Bit(gr.GetHdc(), srcData.Scan0,
+                                         (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                         tmp.Palette.Entries, xPos, yPos, pal);
+                    break;
+                case 24:
+                    bRet = IS40_DrawRGB(gr.GetHdc(), srcData.Scan0,
+                                        (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                        xPos, yPos, pal);
+                    break;
+                case 32:
+                    bRet = IS40_DrawRGBA(gr.GetHdc(), srcData.Scan0,
+                                         (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                         xPos, yPos, pal);
+                    break;
+                default:
+                    bRet = IS40_DrawRGBA(gr.GetHdc(), srcData.Scan0,
+                                         (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                         xPos, yPos, pal);
+                    break;
+            }
+            ((Bitmap)srcImg).UnlockBits(srcData);
+            return bRet;
+        }
+
+        /// <summary>
+        /// The returned image is a clone, so the caller's image is left unchanged. Null is returned
+        /// on failure.
+        /// </summary>
+        public Image DrawEllipse(Image srcImg, Color colorSpec, Point center, uint horizRadius, uint vertRadius, bool fill,
+                          double opacity, RGBQuad[] pal, uint flags)
+        {
+            Image img = (Image)srcImg.Clone();
+            uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
+            BitmapData bmpData = ((Bitmap)img).LockBits(new Rectangle(0, 0, img.Width, img.Height),
+                                                        ImageLockMode.ReadWrite, img.PixelFormat);
+            bool ret;
+            
+            // A null palette is passed with a size of 0.
+            uint palSize = 0;
+            if (pal == null)
+                palSize = 0;
+            else palSize = (uint)pal.GetLength(0);
+
+            // 1bpp images use the routine that takes no opacity or palette. Every other depth uses
+            // bitsPP / 8 bytes per pixel, for example 24 becomes 3.
+            switch (bitsPP)
+            {
+                case 1:
+                    // The colour is passed as a packed ARGB value, for example opaque red is
+                    // 0xFFFF0000.
+                    ret = IS40_DrawEllipseOn1Bit(bmpData.Scan0, (uint)img.Width, (uint)img.Height, (uint)bmpData.Stride, (uint)colorSpec.ToArgb(), 
+                                                 ref center, horizRadius, vertRadius, 
+                                                 fill, flags);
+                    break;
+                default:
+                    // For depths below 8 other than 1, bitsPP / 8 rounds down to 0.
+                    ret = IS40_DrawEllipseOnImage(bmpData.Scan0, (uint)img.Width, (uint)img.Height, bitsPP / 8, (uint)bmpData.Stride, (uint)colorSpec.ToArgb(), 
+                                                 ref center, horizRadius, vertRadius,
+                                                 fill, opacity, pal, palSize, flags);
+                    break;
+            }
+            
+            ((Bitmap)img).UnlockBits(bmpData);
+
+            if (ret) return img;
+            else return null;
+        }
+
+        public bool DrawBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint outWidth, uint outHeight, Color[] pal)
+        {
+            // The bitmap is locked for the whole native draw, and Scan0 is passed as the image
+            // pointer.
+            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
+                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+
+            bool ret = IS40_DrawHBITMAP(gr.GetHdc(), BmpData.Scan0, xPos, yPos, outWidth, outHeight, pal);
+
+            Bmp.UnlockBits(BmpData);
+
+            return ret;
+        }
+
+        public bool DrawBitmapCropped(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint srcXStart, uint srcYStart, uint outWidth, uint outHeight, Color[] pal)
+        {
+            // srcXStart and srcYStart select the top-left corner of the cropped area in source
+            // pixels.
+            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
+                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+
+            bool ret = IS40_DrawHBITMAPCropped(gr.GetHdc(), BmpData.Scan0, xPos, yPos, 
+                                               srcXStart, srcYStart, outWidth, outHeight, 
+                                               pal);
+
+            Bmp.UnlockBits(BmpData);
+
+            return ret;
+        }
+
+        public Image DrawLine(Image srcImg, Color colorSpec, Point start, Point end, uint flags)
+        {
+            // The line is drawn on a clone. The caller's image is left unchanged.
+            Image img = (Image)srcImg.Clone();
+            uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
+            BitmapData bmpData = ((Bitmap)img).LockBits(new Rectangle(0, 0, img.Width, img.Height),
+                                                        ImageLockMode.ReadWrite, img.PixelFormat);
+            bool ret;
+
+            // Same depth split as DrawEllipse. Non-1bpp images pass bitsPP / 8 as bytes per pixel.
+            switch (bitsPP)
+            {
+                case 1:
+                    ret = IS40_DrawLineOn1Bit(bmpData.Scan0, (uint)img.Width, (uint)img.Height,
+                                              (uint)bmpData.Stride, (uint)colorSpec.ToArgb(),
+                                              ref start, ref end, flags);
+                    break;
+                default:
+                    ret = IS40_DrawLineOnImage(bmpData.Scan0, (uint)img.Width, (uint)img.Height,
+                                               bitsPP / 8, (uint)bmpData.Stride, (uint)colorSpec.ToArgb(),
+                                               ref start, ref end, flags);
+                    break;
+            }
+
+            ((Bitmap)img).UnlockBits(bmpData);
+
+            if (ret) return img;
+            else return null;
+        }
+
+        public bool DrawTransparentBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, Color clrTransparent)
+        {
+            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
+                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+            // The transparent colour is passed as a packed ARGB value.
+            bool ret = IS40_DrawTransparentBitmap(gr.GetHdc(), BmpData.Scan0, xPos, yPos, (uint)clrTransparent.ToArgb());
+            Bmp.UnlockBits(BmpData);
+            return ret;
+        }
+
+        public bool DrawTransparentImage(Graphics gr, Image srcImg, int xPos, int yPos, Color clrTransparent)
+        {
+            BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
+                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
+            // The source stride is passed, so padded rows are read correctly.
+            bool ret = IS40_DrawTransparentRGB(gr.GetHdc(), srcData.Scan0, (uint)srcImg.Width, (uint)srcImg.Height, (uint)srcData.Stride, xPos, yPos, (uint)clrTransparent.ToArgb());
+            ((Bitmap)srcImg).UnlockBits(srcData);
+            return ret;
+        }
+
+        public bool StretchDraw(Graphics gr, Image srcImg, int xPos, int yPos, uint outWidth, uint outHeight)
+        {
+            BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
+                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
+            // Depths other than 1 and 8 are drawn with the RGB routine, including 32bpp.
+            uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
+            bool bRet;
+
+            Image tmp = (Image)srcImg.Clone();
+
+            switch (bitsPP)
+            {
+                case 1:
+                    bRet = IS40_StretchDraw1Bit(gr.GetHdc(), srcData.Scan0,
+                                             (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                             tmp.Palette.Entries, xPos, yPos, outWidth, outHeight);
+                    break;
+                case 8:
+                    bRet = IS40_StretchDraw8Bit(gr.GetHdc(), srcData.Scan0,
+                                             (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                             tmp.Palette.Entries, xPos, yPos, outWidth, outHeight);
+                    break;
+                case 24:
+                    bRet = IS40_StretchDrawRGB(gr.GetHdc(), srcData.Scan0,
+                                            (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                            xPos, yPos, outWidth, outHeight);
+                    break;
+                default:
+                    bRet = IS40_StretchDrawRGB(gr.GetHdc(), srcData.Scan0,
+                                            (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                                             xPos, yPos, outWidth, outHeight);
+                    break;
+            }
+            ((Bitmap)srcImg).UnlockBits(srcData);
+
+            // ReleaseHdc must run before gr is used again for GDI+ drawing, or later calls on gr
+            // fail.
+            gr.ReleaseHdc();
+
+            return bRet;
+        }
+
+        // Applies a gamma correction to a copy of the image.
+        public Image AdjustGamma(Image srcImg, double gamma, uint flags)
+        {
+            // The gamma is applied to a clone. InplacePreprocessImage locks it, and
+            // InplacePostprocessImage turns the result into the return value.
+            Image img = (Image)srcImg.Clone();
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            bool ret = IS40_AdjustGamma(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                        procData.BPP, procData.inStride, gamma, flags);
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
+        // Adjusts brightness and contrast of a copy of the image. Both values are given in percent.
+        public Image AdjustBrightnessContrast(Image srcImg, int brightness, int contrast, uint flags)
+        {
+            // Percent is converted to a fraction, so 50 becomes 0.5 and -100 becomes -1.0.
+            double dContrast = contrast / 100d;
+            double dBrightness = brightness / 100d;
+
+            Image img = (Image)srcImg.Clone();
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            bool ret = IS40_AdjustBrightnessContrast(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                                     procData.BPP, procData.inStride,
+                                                     dBrightness, dContrast, flags);
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
+        public Image ApplyConvolutionFilterToImage(Image srcImg, double[,] filter, double k, ChannelsEnum flags)
+        {
+            ProcessData procData;
+            PreprocessImage(srcImg, out procData);
+
+            // The filter is indexed as [row, column], so dimension 0 is its height. For example, a
+            // [3,5] array is 5 wide and 3 high.
+            int filterHeight = filter.GetLength(0);
+            int filterWidth = filter.GetLength(1);
+
+            // The result goes into a separate destination buffer set up by PreprocessImage, so the
+            // source pixels are read unmodified.
+            bool ret = IS40_ApplyConvolutionFilterToImage(procData.hSrc, (uint)srcImg.Width, (uint)srcImg.Height,
+                                                          procData.BPP, procData.inStride,
+                                                          procData.hDst, procData.outStride,
+                                                          (uint)filterWidth, (uint)filterHeight,
+                                                          filter, k, (uint)flags);
+
+            return PostprocessImage(ret, procData);
+        }
+
+        private Image ApplyLUTAndCrossoverMatrixToRGB(Image srcImg, byte[] LUT, double[,] matrix)
+        {
+            ProcessData procData;
+            PreprocessImage(srcImg, out procData);
+
+            // Only the stride and dimensions are passed. The LUT and matrix arrays are marshalled
+            // with no length checks.
+            bool ret = IS40_ApplyLUTAndCrossoverMatrixToRGB(procData.hSrc, (uint)srcImg.Width, (uint)srcImg.Height,
+                                                            procData.inStride, LUT, matrix);
+
+            return PostprocessImage(ret, procData);
+        }
+
+        // Applies one 8 bit lookup table per channel to a copy of the image.
+        public Image ApplyLUTsToImage(Image srcImg, byte[][] LUT)
+        {
+            // LUT must hold at least three tables, or indexing throws before any native call.
+            Image img = (Image)srcImg.Clone();
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            // Each table is pinned so that its address stays valid while native code reads through
+            // lutPtrs.
+            GCHandle hLut0 = GCHandle.Alloc(LUT[0], GCHandleType.Pinned);
+            GCHandle hLut1 = GCHandle.Alloc(LUT[1], GCHandleType.Pinned);
+            GCHandle hLut2 = GCHandle.Alloc(LUT[2], GCHandleType.Pinned);
+
+            IntPtr[] lutPtrs = new IntPtr[3];
+            lutPtrs[0] = hLut0.AddrOfPinnedObject();
+            lutPtrs[1] = hLut1.AddrOfPinnedObject();
+            lutPtrs[2] = hLut2.AddrOfPinnedObject();
+            // The pointer array itself is pinned too, because native code receives only its
+            // address.
+            GCHandle hLutPtrs = GCHandle.Alloc(lutPtrs, GCHandleType.Pinned);
+
+            bool ret = IS40_ApplyLUTsToImage(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                             procData.BPP, procData.inStride,
+                                             hLutPtrs.AddrOfPinnedObject(), 0);
+
+            // The handles are freed only after the native call returns.
+            hLutPtrs.Free();
+            hLut2.Free();
+            hLut1.Free();
+            hLut0.Free();
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
+        // Applies one 16 bit lookup table per channel to the image.
+        public Image ApplyLUTsToImage16(Image srcImg, ushort[][] LUT)
+        {
+            // This works on srcImg itself, not a clone, so the caller's image is modified.
+            Image img = srcImg;
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            GCHandle hLut0 = GCHandle.Alloc(LUT[0], GCHandleType.Pinned);
+            GCHandle hLut1 = GCHandle.Alloc(LUT[1], GCHandleType.Pinned);
+            GCHandle hLut2 = GCHandle.Alloc(LUT[2], GCHandleType.Pinned);
+
+            IntPtr[] lutPtrs = new IntPtr[3];
+            lutPtrs[0] = hLut0.AddrOfPinnedObject();
+            lutPtrs[1] = hLut1.AddrOfPinnedObject();
+            lutPtrs[2] = hLut2.AddrOfPinnedObject();
+            GCHandle hLutPtrs = GCHandle.Alloc(lutPtrs, GCHandleType.Pinned);
+
+            // BPP and stride are passed at half their value, for example 48 and 600 become 24 and
+            // 300.
+            bool ret = IS40_ApplyLUTsToImage(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                             procData.BPP / 2, procData.inStride / 2,
+                                             hLutPtrs.AddrOfPinnedObject(), 512);
+
+            hLutPtrs.Free();
+            hLut2.Free();
+            hLut1.Free();
+            hLut0.Free();
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
+        // Applies the same 16 bit lookup table to the given number of channels of the image.
+        public Image ApplyLUTToImage16(Image srcImg, ushort[] LUT, int channels)
+        {
+            // This also modifies the caller's image in place.
+            Image img = srcImg;
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            // The same LUT array is pinned once per channel, so every entry of lutPtrs points to
+            // the same table.
+            IntPtr[] lutPtrs = new IntPtr[channels];
+            GCHandle[] hLuts = new GCHandle[channels];
+            for (int i = 0; i < channels; i++)
+            {
+                hLuts[i] = GCHandle.Alloc(LUT, GCHandleType.Pinned);
+                lutPtrs[i] = hLuts[i].AddrOfPinnedObject();
+            }
+            GCHandle hLutPtrs = GCHandle.Alloc(lutPtrs, GCHandleType.Pinned);
+
+            // Only the channels entries of lutPtrs exist, so channels must cover what the native
+            // routine reads.
+            bool ret = IS40_ApplyLUTsToImage(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                             procData.BPP / 2, procData.inStride / 2,
+                                             hLutPtrs.AddrOfPinnedObject(), 512);
+
+            // Each pinning handle is released once, matching the allocation loop.
+            for (int i = 0; i < channels; i++)
+            {
+                hLuts[i].Free();
+            }
+            hLutPtrs.Free();
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
+        public Image ApplyMatrixToImage(Image srcImg, uint doFeedback, double feedback, double[] matrix, ChannelsEnum flags)
+        {
+            ProcessData procData;
+            PreprocessImage(srcImg, out procData);
+
+            // doFeedback and feedback are forwarded unchecked. The matrix length is not checked
+            // against the channel count.
+            bool ret = IS40_ApplyMatrixToImage(procData.hSrc, (uint)srcImg.Width, (uint)srcImg.Height,
+                                               procData.BPP, procData.inStride,
+                                               procData.hDst, procData.outStride,
+                                               doFeedback, feedback, matrix, (uint)flags);
+
+            return PostprocessImage(ret, procData);
+        }
+    }
+}
