@@ -5,6 +5,7 @@ Public Class ThumbPanel
     Enum LayoutModeEnum
         Column
         Row
+        None
     End Enum
 
     ''' <summary>
@@ -451,15 +452,16 @@ Public Class ThumbPanel
             ' Se la proprietà layout è LayoutModeEnum.Column restituisce per la prossima thumb
             ' una posizione a destra della precedente
             '
-            If m_layout = LayoutModeEnum.Column Then
+            ' None flows like Column with no per-row count: it wraps only at the panel's width.
+            If m_layout <> LayoutModeEnum.Row Then
                 xx = lastPnl.Right + m_ThumbSpaceWidth
                 yy = lastPnl.Top
                 ' Column fills left to right. It wraps when ThumbsPerRow is 0 and the next thumb
                 ' would overrun pnlMain, or else after every ThumbsPerRow thumbs. Example:
                 ' ThumbsPerRow 3 wraps after indexes 2, 5 and 8.
-                If (m_thumbsPerRow = 0 AndAlso pnlMain.Width < xx + m_ThumbMaxWidth) _
+                If ((m_thumbsPerRow = 0 OrElse m_layout = LayoutModeEnum.None) AndAlso pnlMain.Width < xx + m_ThumbMaxWidth) _
                     OrElse _
-                    (m_thumbsPerRow > 0 AndAlso ((thumbNr + 1) Mod m_thumbsPerRow = 0)) Then
+                    (m_thumbsPerRow > 0 AndAlso m_layout = LayoutModeEnum.Column AndAlso ((thumbNr + 1) Mod m_thumbsPerRow = 0)) Then
                     xx = m_ThumbSpaceWidth
                     ' The new row starts under the previous panel, leaving room for its label.
                     yy = lastPnl.Bottom + Me.m_ThumbTotalSpaceH

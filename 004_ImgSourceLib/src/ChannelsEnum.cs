@@ -11,10 +11,12 @@ namespace ImgSourceLib
         Red = 1,
         Green = 2,
         Blue = 4,
+        alpha = 8,
         RG = Red + Green,
         RB = Red + Blue,
         BG = Green + Blue,
         RGB = Red + Green + Blue,
+        All = RGB + alpha,
         /// <summary>
         /// Equals 9, sharing bit 1 with Red, so a Red mask test also matches this value.
         /// </summary>

@@ -12,49 +12,6 @@ namespace ImgSourceLib
         // Image Conversion and Transformation
         // -------------------------------
 
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage")]
-        static extern bool IS40_DrawRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, Color[] pal);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage1Bit")]
-        static extern bool IS40_Draw1Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, Color[] clrTable);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawImage8Bit")]
-        static extern bool IS40_Draw8Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, Color[] clrTable);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawBitmap")]
-        static extern bool IS40_DrawHBITMAP(IntPtr hDC, IntPtr srcImgPtr, int xPos, int yPos, uint outWidth, uint outHeight, Color[] pal);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawBitmapCropped")]
-        static extern bool IS40_DrawHBITMAPCropped(IntPtr hDC, IntPtr srcImgPtr, int xPos, int yPos, uint srcXStart, uint srcYStart, uint outWidth, uint outHeight, Color[] pal);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawTransparentBitmap")]
-        static extern bool IS40_DrawTransparentBitmap(IntPtr hDC, IntPtr srcBmpPtr, int xPos, int yPos, uint clrTransparent);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawTransparentImage")]
-        static extern bool IS40_DrawTransparentRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, uint clrTransparent);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDrawRGB")]
-        static extern bool IS40_StretchDrawRGB(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, int xPos, int yPos, uint outWidth, uint outHeight);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDraw1Bit")]
-        static extern bool IS40_StretchDraw1Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, uint outWidth, uint outHeight);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_StretchDraw8Bit")]
-        static extern bool IS40_StretchDraw8Bit(IntPtr hDC, IntPtr srcImgPtr, uint width, uint height, uint inStride, Color[] pal, int xPos, int yPos, uint outWidth, uint outHeight);
-
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawEllipseOn1Bit")]
-        static extern bool IS40_DrawEllipseOn1Bit(IntPtr img, uint width, uint height, uint inStride, uint color, ref Point center, uint horizRadius, uint vertRadius, bool fill, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawEllipseOnImage")]
-        static extern bool IS40_DrawEllipseOnImage(IntPtr img, uint width, uint height, uint bytesPP, uint inStride, uint color, ref Point p, uint horizRadius, uint vertRadius, bool fill, double opacity, RGBQuad[] pal, uint palSize, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawLineOn1Bit")]
-        static extern bool IS40_DrawLineOn1Bit(IntPtr img, uint width, uint height, uint inStride, uint color, ref Point start, ref Point end, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_DrawLineOnImage")]
-        static extern bool IS40_DrawLineOnImage(IntPtr img, uint width, uint height, uint bytesPP, uint inStride, uint color, ref Point start, ref Point end, uint flags);
-
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_AdjustGamma")]
-        static extern bool IS40_AdjustGamma(IntPtr hSrc, uint width, uint height, uint bitsPP, uint inStride, double gamma, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_AdjustBrightnessContrast")]
-        static extern bool IS40_AdjustBrightnessContrast(IntPtr hSrc, uint width, uint height, uint bitsPP, uint inStride, double brightness, double contrast, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyConvolutionFilterToImage")]
-        static extern bool IS40_ApplyConvolutionFilterToImage(IntPtr hSrc, uint width, uint height, uint bpp, uint inStride, IntPtr hDst, uint outStride, uint filterWidth, uint filterHeight, double[,] filter, double k, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyLUTAndCrossoverMatrixToRGB")]
-        static extern bool IS40_ApplyLUTAndCrossoverMatrixToRGB(IntPtr hSrc, uint width, uint height, uint inStride, byte[] LUT, double[,] cMatrix);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyLUTsToImage")]
-        static extern bool IS40_ApplyLUTsToImage(IntPtr hSrc, uint width, uint height, uint bpp, uint inStride, IntPtr LUT, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ApplyMatrixToImage")]
-        static extern bool IS40_ApplyMatrixToImage(IntPtr hSrc, uint width, uint height, uint bytesPP, uint inStride, IntPtr hDst, uint outStride, uint DoFeedback, double feedback, double[] matrix, uint flags);
-
         /// <summary>
         /// The drawing routine is chosen by the source bit depth. Depths other than 1, 8 and 24 use
         /// the RGBA path.

@@ -8,27 +8,6 @@ namespace ImgSourceLib
 {
     public partial class ImgSource
     {
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ImageToGrayScale")]
-        static extern bool IS40_ImageToGrayScale(IntPtr src, uint width, uint height, uint channels, uint inStride, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ImageToGrayScale8Bit")]
-        static extern bool IS40_ImageToGrayScale8Bit(IntPtr src, uint width, uint height, uint channels, uint inStride, IntPtr dst, uint outStride, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ImageToGrayScale8BitWeighted")]
-        static extern bool IS40_ImageToGrayScale8BitWeighted(IntPtr src, uint width, uint height, uint channels, uint inStride, IntPtr dst, uint outStride, double rw, double gw, double bw, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_ImageToGrayScaleWeighted")]
-        static extern bool IS40_ImageToGrayScaleWeighted(IntPtr src, uint width, uint height, uint channels, uint inStride, double rw, double gw, double bw, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_QuantizeRGBATo8Bit")]
-        static extern bool IS40_QuantizeRGBATo8Bit(IntPtr hSrc, uint width, uint height, uint inStride, IntPtr hDst, uint outStride, uint nrColors, IntPtr quantPalette, bool FSDither, ref uint actualNrColors, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_QuantizeRGBTo8Bit")]
-        static extern bool IS40_QuantizeRGBTo8Bit(IntPtr hSrc, uint width, uint height, uint inStride, IntPtr hDst, uint outStride, uint nrColors, IntPtr quantPalette, uint FSDither, uint DitherErrorMax, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_RGB24ToRGB16")]
-        static extern bool IS40_RGB24ToRGB16(IntPtr hSrc, uint width, uint height, IntPtr hDst, bool X555, bool SetHighBitIn555);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_RGBTo1Bit")]
-        static extern bool IS40_RGBTo1Bit(IntPtr hSrc, uint width, uint height, uint inStride, IntPtr hDst, uint outStride, uint k, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_RGBTo8BitBestFit")]
-        static extern bool IS40_RGBTo8BitBestFit(IntPtr hSrc, uint width, uint height, uint inStride, IntPtr hDst, uint outStride, uint nrColors, IntPtr quantPalette, uint flags);
-        [DllImport("ImgSourceDLL.dll", EntryPoint = "IS40_RGBTo8BitDithered")]
-        static extern bool IS40_RGBTo8BitDithered(IntPtr hSrc, uint width, uint height, uint inStride, IntPtr hDst, uint outStride, uint nrColors, IntPtr quantPalette, uint ditherStyle, uint ditherErrorMax, uint flags);
-
         // Converts a copy of the supplied image to grayscale.
         public Image ImageToGrayScale(Image src, uint flags)
         {

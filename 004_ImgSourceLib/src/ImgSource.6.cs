@@ -15,11 +15,6 @@ namespace ImgSourceLib
         //////////////////////////////////////////////////////////////////////////////
         #region Variable Declarations
 
-        public enum OriginType
-        {
-            AbsolutePosition,
-            RelativePosition
-        };
         #endregion
 
         /// <summary>

@@ -208,6 +208,13 @@ namespace ImgSourceLib
         {
             public IntPtr hnd = IntPtr.Zero;
         }
+
+        private HISEXTHK GetExtHook()
+        {
+            HISEXTHK hk = new HISEXTHK();
+            hk.hnd = IS40_GetExtHook(0);
+            return hk;
+        }
         
         private uint CloseDest(ObjManager DestMgr)
         {
@@ -612,14 +619,6 @@ namespace ImgSourceLib
             return ret;
         }
 
-        public struct JP2DIM
-        {
-            public uint width;
-            public uint height;
-            public uint pixelBitDepth;
-            public uint compBitDepth;
-        }
-
         public JP2DIM GetJP2Dims(String fileName, uint flags)
         {
             JP2DIM ret = new JP2DIM();
@@ -660,14 +659,6 @@ namespace ImgSourceLib
             FPX_GetLibVersion(sb);
             return sb.ToString();
 		}
-
-        public struct FPXDIM
-        {            
-            public uint width;
-            public uint height;
-            public uint tileWidth;
-            public uint tileHeight;
-        }
 
         public FPXDIM GetFPXDims(String fileName)
         {
@@ -847,19 +838,6 @@ namespace ImgSourceLib
 
             return sb.ToString();
 		}
-
-        public struct RAWDIM
-        {
-            public uint width;
-            public uint height;
-            public string make;
-            public string model;
-            public double isoSpeed;
-            public double shutter;
-            public double aperture;
-            public double focalLens;
-
-        }
 
         public RAWDIM GetRAWDims(String fileName, uint flags)
         {
