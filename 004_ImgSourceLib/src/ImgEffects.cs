@@ -683,58 +683,36 @@ namespace ImgSourceLib
             // library rather than width*bpp.
             uint inStride = (uint)bData.Stride;
 
-            // Calculate the output auto adjusted stride
-            uint outputStride =(uint) (img.Width * Utils.GetImageBytesPP(img));
-
-            // align on 32 bit boundary
-            unchecked 
-            {  
-                if(outputStride%4 != 0)
-                    outputStride += (4 - (outputStride%4));
-            }
-            // Output buffer length in bytes
-            uint len = outputStride * (uint)img.Height;
-
             // Get the input pixel address from the BitmapData
             IntPtr hSrc = bData.Scan0;
 
-            // allocate an output byte data array
-            byte[] outBuf = new byte[len];
-
-            // Pin the output buffer, this is necessary for
-            // the DLLs to be able to process it properly
-            GCHandle gcHandle = GCHandle.Alloc(outBuf,GCHandleType.Pinned); 
-            IntPtr hDst = gcHandle.AddrOfPinnedObject();
+            // The output is a bitmap of the same format that GDI+ owns, locked until
+            // PostprocessImage, so the DLLs write straight into it at its own stride
+            Bitmap dst = new Bitmap(img.Width, img.Height, img.PixelFormat);
+            BitmapData dData = dst.LockBits(new Rectangle(0,0,img.Width, img.Height),
+                ImageLockMode.ReadWrite, img.PixelFormat);
+            IntPtr hDst = dData.Scan0;
 
             // create a class wrapper to pass to the functions
-            processData = new ProcessData(img, bData, hSrc, hDst, (uint)Utils.GetImageBytesPP(img), inStride, outputStride, gcHandle);
+            processData = new ProcessData(img, bData, hSrc, hDst, (uint)Utils.GetImageBytesPP(img), inStride, (uint)dData.Stride, new GCHandle());
+            processData.dst = dst;
+            processData.dData = dData;
         }
 
         // Performs the postporcessing
         private Image PostprocessImage(bool res,ProcessData processData)
         {
-            // first free the pinned object
-            processData.gcHandle.Free();
-            // unlock our source bits
+            // unlock our source and output bits; the output bitmap now holds the result
             ((Bitmap)processData.img).UnlockBits(processData.bData);
+            processData.dst.UnlockBits(processData.dData);
 
             if(!res) // not sucessful
                 return null;
 
             Bitmap dimg = null;
-            // Here is an evil trick, that saves us a potentially painfully 
-            // slow copy. Since the library knows what to do with the image
-            // we can pass it the byte array without actually doing a copy
-            // of the data
-            // Make a new Bitmap that contains the effect applied to the original
             try 
             {                  
-                dimg = new Bitmap(
-                    processData.img.Width,
-                    processData.img.Height,
-                    (int)processData.outStride,
-                    processData.img.PixelFormat,
-                    processData.hDst);
+                dimg = processData.dst;
             } 
             catch
             {
@@ -778,26 +756,16 @@ namespace ImgSourceLib
         // Performs the postporcessing
         private Image InplacePostprocessImage(bool res,InplaceProcessData inplaceProcessData)
         {           
-            // unlock our source bits
+            // unlock our source bits, which writes the effect into the image
             ((Bitmap)inplaceProcessData.img).UnlockBits(inplaceProcessData.bData);
 
             if(!res) // not sucessful
                 return null;
             
             Bitmap dimg = null;
-            // Here is an evil trick, that saves us a potentially painfully 
-            // slow copy. Since the library knows what to do with the image
-            // we can pass it the byte array without actually doing a copy
-            // of the data
-            // Make a new Bitmap that contains the effect applied to the original
             try 
             {                  
-                dimg = new Bitmap(
-                    inplaceProcessData.img.Width,
-                    inplaceProcessData.img.Height,
-                    (int)inplaceProcessData.outStride,
-                    inplaceProcessData.img.PixelFormat, 
-                    inplaceProcessData.hDst);
+                dimg = (Bitmap)inplaceProcessData.img;
             } 
             catch
             {
@@ -2431,17 +2399,17 @@ namespace ImgSourceLib
             return (byte)(x + 0.5f);
         }
 
-        private unsafe void imagetoarray(byte* src, float [] dest, int N)
+        private unsafe void imagetoarray(byte* src, float [] dest, int N, int rowLen, int stride)
         {
             for (int i = 0; i<N;i++)
-                dest[i] = (float)src[i];
+                dest[i] = (float)src[i / rowLen * stride + i % rowLen];
         }
 
 
-        private unsafe void arraytoimage(byte* dest, float [] src, int N)
+        private unsafe void arraytoimage(byte* dest, float [] src, int N, int rowLen, int stride)
         {
             for (int i = 0; i<N;i++)
-                dest[i] = RoundToByte(src[i]);
+                dest[i / rowLen * stride + i % rowLen] = RoundToByte(src[i]);
         }
 
         private unsafe float [] ImageToArray(Image src)
@@ -2458,9 +2426,8 @@ namespace ImgSourceLib
                 System.Drawing.Imaging.PixelFormat.Format24bppRgb); 
 
             byte* src1 = (byte *)(void *)bitmapData.Scan0;
-            // Copies width*height*3 bytes straight from Scan0, so any row padding in the stride is
-            // not skipped.
-            imagetoarray(src1, res, src.Width*src.Height*3);
+            // Copies width*height*3 bytes from Scan0, skipping the row padding in the stride.
+            imagetoarray(src1, res, src.Width*src.Height*3, src.Width*3, bitmapData.Stride);
             bmp.UnlockBits(bitmapData);
             return res;
         }
@@ -2475,7 +2442,7 @@ namespace ImgSourceLib
                 ImageLockMode.WriteOnly,
                 PixelFormat.Format24bppRgb); 
             byte* img2 = (byte *)(void *)bitmapData.Scan0;
-            arraytoimage(img2, src, 3*nb.Width*nb.Height);
+            arraytoimage(img2, src, 3*nb.Width*nb.Height, 3*nb.Width, bitmapData.Stride);
             nb.UnlockBits(bitmapData);
             return nb; 
         }
@@ -3469,7 +3436,7 @@ namespace ImgSourceLib
 
         /// <summary>
         /// Holds what an effect writing to a separate buffer needs after the native call: the
-        /// locked source, both addresses and strides, and the pin handle for the output buffer.
+        /// locked source, both addresses and strides, and the locked output bitmap.
         /// </summary>
         private class ProcessData
         {
@@ -3481,6 +3448,8 @@ namespace ImgSourceLib
             public uint outStride;
             public GCHandle gcHandle;
             public uint BPP;
+            public Bitmap dst;
+            public BitmapData dData;
 
             public ProcessData(Image _img, BitmapData _bData, IntPtr _hSrc, IntPtr _hDst,
                 uint _BPP, uint _inStride, uint _outStride, GCHandle _gcHandle)

@@ -262,6 +262,34 @@ namespace ImgSourceLib
             return InplacePostprocessImage(ret, procData);
         }
 
+        // Maps inMin..inMax to outMin..outMax (0 to 255) on a copy of the image, through the
+        // gamma curve adjust (1 is linear, above 1 brightens the midtones).
+        public Image Levels(Image srcImg, int inMin, int inMax, int outMin, int outMax, double adjust)
+        {
+            byte[] lut = new byte[256];
+            for (int i = 0; i < 256; i++)
+            {
+                double v = Math.Min(Math.Max((i - inMin) / (double)Math.Max(inMax - inMin, 1), 0), 1);
+                lut[i] = (byte)Math.Round(outMin + (outMax - outMin) * Math.Pow(v, 1 / adjust));
+            }
+
+            return ApplyLUTsToImage(srcImg, new byte[][] { lut, lut, lut });
+        }
+
+        // Brings the mean brightness of a 24 bit copy of the image to the middle of the two
+        // thresholds (0 to 255).
+        public Image AutoBrightness(Image srcImg, uint lowThreshold, uint highThreshold, uint mode)
+        {
+            Image img = Utils.ConvertTo24Bits(srcImg);
+            InplaceProcessData procData;
+            InplacePreprocessImage(img, out procData);
+
+            bool ret = IS40_AutoBrightnessRGB(procData.hSrc, (uint)img.Width, (uint)img.Height,
+                                              procData.inStride, lowThreshold, highThreshold, mode);
+
+            return InplacePostprocessImage(ret, procData);
+        }
+
         public Image ApplyConvolutionFilterToImage(Image srcImg, double[,] filter, double k, ChannelsEnum flags)
         {
             ProcessData procData;

@@ -164,8 +164,8 @@ namespace ImgSourceLib
         
         /// <summary>
         /// Same stride arithmetic as PreprocessImage, but source and destination are the image's
-        /// own Scan0, so native calls write straight into srcImg. The bits are unlocked before
-        /// returning, and the native call later still uses the recorded Scan0.
+        /// own Scan0, so native calls write straight into srcImg. The bits stay locked until
+        /// InplacePostprocessImage, since the locked Scan0 is valid only until then.
         /// </summary>
         private void InplacePreprocessImage(Image img, out InplaceProcessData inplaceProcessData)
         {
@@ -180,23 +180,24 @@ namespace ImgSourceLib
             IntPtr hDst = bData.Scan0;
 
             inplaceProcessData = new InplaceProcessData(img, bData, hSrc, hDst, (uint)Utils.GetImageBytesPP(img), inStride, outStride);
-            ((Bitmap)img).UnlockBits(bData);
         }
 
         /// <summary>
-        /// Wraps hDst in a new Bitmap using outStride; on failure or a constructor exception the
-        /// result is null. Callers that only need the in-place effect ignore the return value.
+        /// Unlocks the bits, which writes the native result into the image, and returns that image;
+        /// on failure the result is null. Callers that only need the in-place effect ignore the
+        /// return value.
         /// </summary>
         private Image InplacePostprocessImage(bool res, InplaceProcessData inplaceProcessData)
         {
+            ((Bitmap)inplaceProcessData.img).UnlockBits(inplaceProcessData.bData);
             if (!res)
                 return null;
 
-            /* Create Image from Output Buffer */
+            /* The image now holds the output */
             Bitmap dstImg = null;
             try
             {
-                dstImg = new Bitmap(inplaceProcessData.img.Width, inplaceProcessData.img.Height, (int)inplaceProcessData.outStride, inplaceProcessData.img.PixelFormat, inplaceProcessData.hDst);
+                dstImg = (Bitmap)inplaceProcessData.img;
             }
             catch
             {
@@ -488,14 +489,12 @@ namespace ImgSourceLib
             InplaceProcessData inplaceProcessData;
             // Packed 32-bit rows need no padding: 4 bytes per pixel is always a multiple of 4.
             uint dstStride = (uint)(4 * image.Width);
-            // The source bits are already unlocked when this returns, but hSrc is still used by
-            // the native call below.
             InplacePreprocessImage(image, out inplaceProcessData);
             bool res = IS40_CombineRGBAndAToRGBA(inplaceProcessData.hSrc, (uint)image.Width, (uint)image.Height, inplaceProcessData.inStride,
                                                   alpha, (uint)image.Width, bDataDst.Scan0, dstStride,
                                                   fillAlpha, flags);
             dstImg.UnlockBits(bDataDst);
-            /* InplacePostprocessImage( .. ) copies inplaceProcessData.hDst, so it must not be disposed before! */
+            /* InplacePostprocessImage( .. ) unlocks the image, so it must not be disposed before! */
             InplacePostprocessImage(res, inplaceProcessData);
 
             if (disposeImage)

@@ -765,12 +765,10 @@ public partial class ImgSource
 			
 			ObjManager Dest = OpenFileDest(fileName, append);
 			Seek( Dest, 0, OriginType.AbsolutePosition);
-			// The stride is GetStride of the width multiplied by bytes per pixel. The native
-			// writer reads rows at this spacing, not at BitmapData.Stride.
-			uint stride = Utils.GetStride((uint)pImg.Width);
-			stride = stride * (uint)Utils.GetImageBytesPP( pImg ); 
+			// The native writer reads rows at the locked bits' own stride.
+			uint stride = (uint)imgData.Stride;
 
-			ret = IS40_WriteJPG( Dest.objManager, imgPointer, (uint)pImg.Width, (uint)pImg.Height, (uint)Utils.GetImageBitsPP( pImg ), stride, quality, ref DPIStruct, flags);
+			ret = IS40_WriteJPG( Dest.objManager, imgPointer, (uint)pImg.Width, (uint)pImg.Height, (uint)Utils.GetImageBitsPP( pImg ), stride, quality, DPIStruct, flags);
 			// The destination is closed before the bits are unlocked, so the buffer stays valid
 			// for the whole write.
 			CloseDest( Dest );

@@ -104,6 +104,7 @@ namespace ImgSourceLib
             }
         }
 
+        [StructLayout(LayoutKind.Sequential)]
         public class IS4DPIStruct
         {
             public double DPIX = 0.0;
@@ -329,6 +330,73 @@ namespace ImgSourceLib
 
         #region Miscellaneous
 
+        /// <summary>
+        /// Reads any file whose type the library recognises as a 24-bit image, or returns null.
+        /// While DefaultProfile names a readable ICC file it is the output profile, to which an
+        /// image carrying its own profile is converted.
+        /// </summary>
+        public Image ReadImage(string fileName)
+        {
+            Bitmap image = null;
+            byte[] profile = null;
+            try
+            {
+                profile = File.ReadAllBytes(defaultProfile);
+            }
+            catch
+            {
+                profile = null;
+            }
+            ICCProfile iccProfile = null;
+            GCHandle h = new GCHandle();
+            if (profile != null)
+            {
+                h = GCHandle.Alloc(profile, GCHandleType.Pinned);
+                iccProfile = new ICCProfile();
+                iccProfile.handle = h.AddrOfPinnedObject();
+                iccProfile.ICCLenght = (uint)profile.Length;
+                SetOutputICCProfile(ref iccProfile);
+            }
+
+            ObjManager srcMgr = OpenFileSource(fileName);
+            FileType type = (FileType)IS40_GuessFileType(srcMgr.objManager);
+            Seek(srcMgr, 0, OriginType.AbsolutePosition);
+            uint width = 0, height = 0;
+            IntPtr buffer = IntPtr.Zero;
+            if (type != FileType.Error)
+                buffer = IS40_ReadImage(srcMgr.objManager, ref width, ref height, 24, 0);
+            CloseSource(srcMgr);
+
+            if (profile != null)
+            {
+                iccProfile = null;
+                SetOutputICCProfile(ref iccProfile);
+                h.Free();
+            }
+
+            if (buffer != IntPtr.Zero)
+            {
+                // The rows are padded to 4 bytes; each is copied into a bitmap GDI+ owns, at its
+                // stride, and the native buffer is freed.
+                int stride = (int)width * 3;
+                if (stride % 4 != 0)
+                    stride += (4 - (stride % 4));
+                image = new Bitmap((int)width, (int)height, PixelFormat.Format24bppRgb);
+                BitmapData bData = image.LockBits(new Rectangle(0, 0, image.Width, image.Height), ImageLockMode.WriteOnly, image.PixelFormat);
+                byte[] row = new byte[stride];
+                for (int y = 0; y < height; y++)
+                {
+                    Marshal.Copy(new IntPtr(buffer.ToInt64() + (long)y * stride), row, 0, stride);
+                    Marshal.Copy(row, 0, new IntPtr(bData.Scan0.ToInt64() + (long)y * bData.Stride), (int)width * 3);
+                }
+                image.UnlockBits(bData);
+                Marshal.FreeHGlobal(buffer);
+                // The native buffer stores R,G,B while GDI+ keeps B,G,R.
+                ReorderChannels(image, new byte[] { 2, 1, 0 });
+            }
+            return image;
+        }
+
         public void DeleteImage(System.Drawing.Image img)
         {
             if (img == null)
@@ -338,23 +406,8 @@ namespace ImgSourceLib
 
             try
             {
-                Bitmap srcBmp = (Bitmap)img;
-                // The buffer behind the image is freed on the assumption that it came from
-                // Marshal.AllocHGlobal, as with images wrapped around native reads. Any failure,
-                // such as a non-Bitmap image, is swallowed.
-                BitmapData bitmapData = srcBmp.LockBits(new Rectangle(0, 0, srcBmp.Width, srcBmp.Height), ImageLockMode.ReadWrite, srcBmp.PixelFormat);
-                Marshal.FreeHGlobal(bitmapData.Scan0);
-                srcBmp.UnlockBits(bitmapData);
-            }
-            catch
-            {
-                // Ignore
-            }
-
-            try
-            {
-                // Dispose runs even if freeing the buffer failed, so the managed object is always
-                // released.
+                // The image owns its pixels (ReadImage copies the native buffer and frees it), so
+                // disposing it releases everything.
                 img.Dispose();
             }
             catch

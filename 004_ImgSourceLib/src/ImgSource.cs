@@ -2701,7 +2701,7 @@ namespace ImgSourceLib
 			uint uBitsPerPixel, 
 			uint uRowStride, 
 			uint uQuality, 
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint  uFlags 
 			);
 

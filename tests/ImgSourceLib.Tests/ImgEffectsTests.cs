@@ -1,0 +1,42 @@
+using System.Drawing;
+using ImgSourceLib;
+using Xunit;
+
+public class ImgEffectsTests
+{
+    readonly ImgEffects fx = new ImgEffects();
+
+    [Fact]
+    public void InvertImage_InvertsEveryChannel()
+    {
+        Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => Color.FromArgb(30, 20, 10));
+        Assert.Equal(Color.FromArgb(225, 235, 245), ((Bitmap)fx.InvertImage(img)).GetPixel(4, 2));
+    }
+
+    [Fact]
+    public void MaximumFilter_SpreadsBrightPixel()
+    {
+        Bitmap img = ImgSourceTests.Fill(5, 5, (x, y) => x == 2 && y == 2 ? Color.White : Color.Black);
+        Bitmap res = (Bitmap)fx.MaximumFilter(img, 3, ChannelsEnum.All);
+        for (int y = 0; y < 5; y++)
+            for (int x = 0; x < 5; x++)
+                Assert.Equal(x > 0 && x < 4 && y > 0 && y < 4 ? Color.White.ToArgb() : Color.Black.ToArgb(), res.GetPixel(x, y).ToArgb());
+    }
+
+    [Fact]
+    public void AutoLevels_StretchesToFullRange()
+    {
+        Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => x < 2 ? Color.FromArgb(50, 60, 70) : Color.FromArgb(150, 160, 170));
+        Bitmap res = fx.AutoLevels(img);
+        Assert.Equal(Color.FromArgb(0, 0, 0), res.GetPixel(0, 2));
+        Assert.Equal(Color.FromArgb(255, 255, 255), res.GetPixel(4, 0));
+    }
+
+    [Fact]
+    public void ImageDenoising_KeepsUniformColour()
+    {
+        Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => Color.FromArgb(30, 120, 200));
+        Bitmap res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, true);
+        Assert.Equal(Color.FromArgb(30, 120, 200), res.GetPixel(4, 2));
+    }
+}
