@@ -284,6 +284,21 @@ Public Class Thumbs
             Public ImageSize As System.Drawing.Size
             Public FileSize As Long
             Public ImageType As String
+
+            ''' <summary>
+            ''' Reads the .tdf that CreateThumb writes.
+            ''' </summary>
+            Public Shared Function LoadFromFile(ByVal FileName As String) As ImageInfo
+                Dim Info As New ImageInfo
+                Dim Reader As New XmlTextReader(FileName)
+                Reader.MoveToContent()
+                Info.ImageSize = New System.Drawing.Size(CInt(Reader.GetAttribute("ImageSizeWidth")), CInt(Reader.GetAttribute("ImageSizeHeight")))
+                Info.ImageType = Reader.GetAttribute("ImageType")
+                Info.FileSize = CLng(Reader.GetAttribute("FileSize"))
+                Info.CreationDate = DateTime.FromFileTime(CLng(Reader.GetAttribute("CreationTime")))
+                Reader.Close()
+                Return Info
+            End Function
         End Class
 
 
@@ -296,13 +311,13 @@ Public Class Thumbs
             Dim tmp As String
             tmp = File.DirectoryName
             tmp = tmp.Replace(":\", "``")
-            tmp = tmp.Replace("\", "`")
+            tmp = tmp.Replace(Path.DirectorySeparatorChar, "`"c)
             tmp = tmp + "`" + File.Name.Remove(File.Name.Length - File.Extension.Length) + "_" + File.Extension.Split("."c)(1)
             CodedFileName = tmp
         End Function
 
         ''' <summary>
-        ''' The result always ends with "\" and the folder is created if missing. A failed create is
+        ''' The result always ends with the separator and the folder is created if missing. A failed create is
         ''' not reported.
         ''' </summary>
         Private Function GetCacheFolder() As String
@@ -318,9 +333,9 @@ Public Class Thumbs
                 tmp = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), tmp)
             End If
 
-            'assure that it ends with "\"
-            If ((tmp.Length = 0) OrElse (tmp(tmp.Length - 1) <> "\")) Then
-                tmp += "\"
+            'assure that it ends with the separator
+            If ((tmp.Length = 0) OrElse (tmp(tmp.Length - 1) <> Path.DirectorySeparatorChar)) Then
+                tmp += Path.DirectorySeparatorChar
 
             End If
 

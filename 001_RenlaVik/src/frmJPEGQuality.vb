@@ -1,7 +1,7 @@
 Public Class frmJPEGQuality
 
     Public Sub ShowProfileOption()
-        Me.Width += 30
+        Me.Size += New Size(30, 40)
         chkEmbedProfile.Checked = False
         chkEmbedProfile.Visible = True
     End Sub

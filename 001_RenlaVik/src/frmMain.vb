@@ -303,7 +303,7 @@ Public Class frmMain
             frmRenameFile.txtFileName.Text = Path.GetFileName(strFileName)
             If frmRenameFile.ShowDialog(Me) = DialogResult.OK Then
                 Try
-                    File.Move(strFileName, Path.GetDirectoryName(strFileName) & "\" & frmRenameFile.txtFileName.Text)
+                    File.Move(strFileName, Path.Combine(Path.GetDirectoryName(strFileName), frmRenameFile.txtFileName.Text))
                     RenameImage(ctrlThumbnail, strFileName, frmRenameFile.txtFileName.Text)
 
                 Catch ex As Exception
@@ -339,7 +339,7 @@ Public Class frmMain
     ''' (case-insensitive), and finally reloads the whole folder.
     ''' </summary>
     Private Sub RenameImage(ByVal thumb As Control, ByVal fileName As String, ByVal newName As String)
-        Dim newFileName As String = Path.GetDirectoryName(fileName) & "\" & newName
+        Dim newFileName As String = Path.Combine(Path.GetDirectoryName(fileName), newName)
         thumb.Tag = newFileName
         ThumbPanel1.SetLabel(thumb, newName)
 

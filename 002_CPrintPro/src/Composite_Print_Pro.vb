@@ -411,14 +411,18 @@ Public Class Composite_Print_Pro
         ImgList = _imglist
 
         Dim I As Integer
+        Rotated.Clear()
         For I = 0 To ImgList.Count - 1
             ' Rotated is indexed in parallel with ImgList.
             Rotated.Add(False)
         Next
 
         ' Item 0 is always a menu item, either the first composite layout or "Full Page Images".
-        Dim Item As ToolStripMenuItem = tlbLayout.DropDownItems(0)
-        Item.Checked = True
+        ' It is checked only while no layout has been chosen, as in the other overload.
+        If curLayoutMenu Is Nothing Then
+            Dim Item As ToolStripMenuItem = tlbLayout.DropDownItems(0)
+            Item.Checked = True
+        End If
 
         'Enable controls
         cpTool.Enabled = True
@@ -446,6 +450,7 @@ Public Class Composite_Print_Pro
         End If
 
         Dim I As Integer
+        Rotated.Clear()
         For I = 0 To ImgList.Count - 1
             Rotated.Add(False)
         Next
@@ -479,13 +484,14 @@ Public Class Composite_Print_Pro
     End Sub
     Private Sub GenerateRectangle(ByVal data As LayoutBlock)
         Dim columns As Integer = data.ImagesPerLine
-        ' Assigning the quotient to an Integer rounds it, so 6 images at 3 per line give 2 rows of
-        ' 3.
-        Dim rows As Integer = data.ImageNumber / data.ImagesPerLine
+        ' Rows are rounded up and the last row stops at ImageNumber cells, so 5 images at 2 per line
+        ' give rows of 2, 2 and 1.
+        Dim rows As Integer = (data.ImageNumber - 1) \ data.ImagesPerLine + 1
         Dim i, j, I2 As Integer
         For i = 0 To rows - 1
             For j = 0 To columns - 1
                 I2 = i * columns + j
+                If I2 >= data.ImageNumber Then Exit For
 
                 ' Rows step by cell height plus PadY plus lblHeight, leaving a caption strip under
                 ' each cell.
@@ -1213,8 +1219,8 @@ Public Class Composite_Print_Pro
     End Sub
 
     Private Sub drawImages(ByVal Index As Integer, ByVal Graph As System.Drawing.Graphics)
-        ' A page index past the last page draws nothing.
-        If Index >= imgPages.Count Then
+        ' A panel no longer in pnlPages (index -1) or past the last page draws nothing.
+        If Index < 0 OrElse Index >= imgPages.Count Then
             Exit Sub
         End If
 
@@ -1241,7 +1247,7 @@ Public Class Composite_Print_Pro
         Return Nothing
     End Function
     ''' <summary>
-    ''' Builds folder\name plus a zero-padded counter plus "." plus the file-type text. Value 4,
+    ''' Builds folder/name plus a zero-padded counter plus "." plus the file-type text. Value 4,
     ''' start 1 and 3 digits give "005". Counters longer than the digit count are not cut.
     ''' </summary>
     Private Function GeneratePath(ByVal Value As Integer, ByVal startP As String, ByVal name As String)
@@ -1256,7 +1262,7 @@ Public Class Composite_Print_Pro
             strN = "0" & strN
         Next
 
-        strP = startP & "\" & name & strN & "." & fileExt
+        strP = IO.Path.Combine(startP, name & strN & "." & fileExt)
 
         Return strP
     End Function
@@ -2000,8 +2006,12 @@ Public Class Composite_Print_Pro
         Dim dstImage As Image = New Bitmap(Math.Min(srcRect.Width, img.Width - srcRect.X), _
             Math.Min(srcRect.Height, img.Height - srcRect.Y), Imaging.PixelFormat.Format24bppRgb)
         Dim dstGraphic As Graphics = Graphics.FromImage(dstImage)
-        dstGraphic.DrawImage(img, New Rectangle(0, 0, dstImage.Width, dstImage.Height), _
+        ' Drawn from a copy: under Mono's GDI+ a 24bpp bitmap that has been drawn from crashes a
+        ' later RotateFlip, and AutoRotate and DeRotate turn the caller's images.
+        Dim srcImage As Image = CType(img.Clone(), Image)
+        dstGraphic.DrawImage(srcImage, New Rectangle(0, 0, dstImage.Width, dstImage.Height), _
         New Rectangle(srcRect.X, srcRect.Y, dstImage.Width, dstImage.Height), GraphicsUnit.Pixel)
+        srcImage.Dispose()
         dstImage = ResizeImage(dstImage, dstRect.Width, dstRect.Height, _ResizeMode)
         gr.DrawImage(dstImage, dstRect.X, dstRect.Y, dstImage.Width, dstImage.Height)
         dstImage.Dispose()
@@ -2165,8 +2175,7 @@ Public Class Composite_Print_Pro
     Private Declare Function IS40_ResizeImage Lib "_ISource40.dll" Alias "_IS40_ResizeImage" (ByVal pImgSrc As IntPtr, ByVal uWidth As Integer, ByVal uHeight As Integer, ByVal uInRowStride As Integer, ByVal pImgDest As IntPtr, ByVal uOutWidth As Integer, ByVal uOutHeight As Integer, ByVal uOutRowStride As Integer, ByVal uComponentsPerPixel As Integer, ByVal uMode As Integer, ByVal uFlags As Integer) As Integer
 
     ''' <summary>
-    ''' Returns Nothing when the native resize reports 0 or when the result bitmap cannot be
-    ''' created.
+    ''' Returns Nothing when the native resize reports 0.
     ''' </summary>
     Private Function ResizeImage(ByVal img As Image, ByVal newWidth As Integer, ByVal newHeight As Integer, ByVal Mode As ResizeMode) As Image
         'Resize an image using current pring resize mode
@@ -2199,36 +2208,23 @@ Public Class Composite_Print_Pro
         ' The source stride comes from GDI+ and may include padding, so it is passed as is rather
         ' than computed from the width.
         rowStride = bitmapData.Stride
-        ' Rows in the output buffer are padded to a multiple of 4 bytes, because GDI+ requires
-        ' that for the stride of a bitmap built over memory. For example, a width of 101 gives 303
-        ' bytes, padded to 304.
-        Dim outRowStride As Integer = newWidth * 3 'Obtain the length of a line in the output picture
-        If outRowStride Mod 4 <> 0 Then
-            outRowStride = outRowStride + (4 - (outRowStride Mod 4))
-        End If 'padding on 4 bytes algorithm
-        Dim outPixelSize As Integer
-        outPixelSize = outRowStride * newHeight
+        Dim outRowStride As Integer
 
         'Get address of first line.
         scan0 = bitmapData.Scan0
 
         'Allocate the memory to store the resized image 
-        Dim outImage(outPixelSize) As Byte
-        ' VB array bounds are inclusive, so the buffer holds outPixelSize + 1 bytes. For a 101 x
-        ' 50 output that is 304 x 50 + 1 = 15201.
-        Dim ImageHandler As System.Runtime.InteropServices.GCHandle
-        ' Pinned so the native resizer can write through a fixed address that the garbage
-        ' collector will not move.
-        ImageHandler = System.Runtime.InteropServices.GCHandle.Alloc(outImage, _
-        System.Runtime.InteropServices.GCHandleType.Pinned)
+        ' GDI+ owns the destination bitmap and hands out its locked rows, so the native resizer
+        ' writes into them and UnlockBits stores them; its Stride is the row length to pass.
+        Dim outImg As Bitmap = New Bitmap(newWidth, newHeight, Imaging.PixelFormat.Format24bppRgb)
+        Dim outData As Imaging.BitmapData = outImg.LockBits(New Rectangle(0, 0, newWidth, newHeight), Imaging.ImageLockMode.WriteOnly, outImg.PixelFormat)
+        outRowStride = outData.Stride
         Dim res As Integer
-        Dim outPicturePtr As System.IntPtr
-        outPicturePtr = ImageHandler.AddrOfPinnedObject
-        outScan0 = outPicturePtr
+        outScan0 = outData.Scan0
         'Apply the source to resize the image from the original using the selected method 
         res = IS40_ResizeImage(scan0, img.Width, img.Height, rowStride, outScan0, newWidth, newHeight, outRowStride, 3, Mode, 0)
 
-        ImageHandler.Free()
+        outImg.UnlockBits(outData)
 
         'Unlock the original bits
         CType(img, Bitmap).UnlockBits(bitmapData)
@@ -2240,21 +2236,6 @@ Public Class Composite_Print_Pro
         'Check result
         If res = 0 Then
             'Something was wrong and the image was not resized
-            Return Nothing
-        End If
-
-        'Create the resulted image
-        Dim outImg As Bitmap = Nothing
-        Try
-            ' The bitmap is created over the buffer using the padded outRowStride, not newWidth *
-            ' 3.
-            outImg = New Bitmap(newWidth, newHeight, outRowStride, Imaging.PixelFormat.Format24bppRgb, outPicturePtr)
-        Catch
-            outImg = Nothing
-        End Try
-
-        If outImg Is Nothing Then
-            'Check if the image was created
             Return Nothing
         End If
 

@@ -661,7 +661,7 @@ Public Class ThumbPanel
             Dim ww As Integer = StoredImgW
             ' Example: 1024 by 768 becomes 256 by 192. Square images take this branch.
             Dim hh As Integer = (StoredImgW / img.Width) * img.Height
-            newImg = New Bitmap(ww, hh, img.PixelFormat)
+            newImg = New Bitmap(ww, hh)
             g = g.FromImage(newImg)
             g.Clear(Color.White)
             g.DrawImage(img, 0, 0, ww, hh)
@@ -670,7 +670,7 @@ Public Class ThumbPanel
             ' Example: 600 wide and 1200 high becomes 128 by 256.
             Dim ww As Integer = (StoredImgW * img.Width) / img.Height
             Dim hh As Integer = StoredImgW
-            newImg = New Bitmap(ww, hh, img.PixelFormat)
+            newImg = New Bitmap(ww, hh)
             g = g.FromImage(newImg)
             g.Clear(Color.White)
             g.DrawImage(img, 0, 0, ww, hh)

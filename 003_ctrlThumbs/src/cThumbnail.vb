@@ -104,7 +104,7 @@ Public Class cThumbnail
     End Sub
 
     Private Function ResizeImage(ByVal img As Image, ByVal w As Integer, ByVal h As Integer) As Image
-        Dim newImg As New Bitmap(w, h, img.PixelFormat)
+        Dim newImg As New Bitmap(w, h)
         Dim g As Graphics
         ' FromImage is shared, so calling it through the unset variable g is valid.
         g = g.FromImage(newImg)

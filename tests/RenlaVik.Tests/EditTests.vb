@@ -1,0 +1,114 @@
+Imports System.Drawing.Imaging
+Imports RenlaVik
+
+Public Class EditTests
+    Implements IDisposable
+
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "ed" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dir, True)
+    End Sub
+
+    ''' <summary>A file of one colour, and the editor shown on it.</summary>
+    Private Function OpenEditor(name As String, fmt As ImageFormat, c As Color) As frmEdit
+        Dim p As String = Path.Combine(dir, name)
+        Using b As New Bitmap(120, 80)
+            Graphics.FromImage(b).Clear(c)
+            b.Save(p, fmt)
+        End Using
+        Dim f As New frmEdit(New ImgSourceLib.ImgSource(), New ImgSourceLib.ImgEffects(), p, Nothing)
+        f.Show()
+        Return f
+    End Function
+
+    Private Shared Function Load(p As String) As Bitmap
+        Return New Bitmap(New MemoryStream(File.ReadAllBytes(p)))
+    End Function
+
+    ''' <summary>Does act to the next modal dialog of type T once it is open.</summary>
+    Private Shared Sub Answer(Of T As Form)(act As Action(Of T))
+        Dim tm As New Timer With {.Interval = 100}
+        AddHandler tm.Tick, Sub()
+                                Dim d As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Modal)
+                                If d IsNot Nothing Then tm.Stop() : act(d)
+                            End Sub
+        tm.Start()
+    End Sub
+
+    <Fact>
+    Public Sub AppliedEffectIsSaved()
+        Using f As frmEdit = OpenEditor("a.png", ImageFormat.Png, Color.FromArgb(200, 50, 10))
+            f.lstEffects.SelectedItem = "Invert Image"
+            f.btnApply.PerformClick()
+            f.btnSave.PerformClick()
+            Assert.True(f.ImageSaved)
+            Assert.Equal(Color.FromArgb(55, 205, 245), Load(Path.Combine(dir, "a.png")).GetPixel(60, 40))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub JpegIsSavedAtTheChosenQuality()
+        Using f As frmEdit = OpenEditor("a.jpg", ImageFormat.Jpeg, Color.Gray)
+            Answer(Of frmJPEGQuality)(Sub(q)
+                                          q.nudQuality.Value = 20
+                                          q.btnOK.PerformClick()
+                                      End Sub)
+            f.btnSave.PerformClick()
+            ' The first luminance quantizer of the standard table at quality 20: 16 * 250 / 100.
+            Dim data As Byte() = File.ReadAllBytes(Path.Combine(dir, "a.jpg"))
+            Dim i As Integer = 0
+            While Not (data(i) = &HFF AndAlso data(i + 1) = &HDB)
+                i += 1
+            End While
+            Assert.Equal(40, CInt(data(i + 5)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsWritesACopyAndNamesIt()
+        Dim copy As String = Path.Combine(dir, "copy.png")
+        Using f As frmEdit = OpenEditor("a.png", ImageFormat.Png, Color.Red)
+            Answer(Of Form)(Sub(d)
+                                d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = copy
+                                CType(d.AcceptButton, Button).PerformClick()
+                            End Sub)
+            f.btnSaveAs.PerformClick()
+            Assert.Equal(copy, f.ImageSavedPath)
+            Assert.Equal(Color.FromArgb(255, 0, 0), Load(copy).GetPixel(1, 1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmbedProfileBoxIsClearOfTheButtons()
+        Using q As New frmJPEGQuality()
+            q.ShowProfileOption()
+            Assert.False(q.chkEmbedProfile.Bounds.IntersectsWith(q.btnOK.Bounds))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextToolTextIsInTheSavedImage()
+        Using f As frmEdit = OpenEditor("t.png", ImageFormat.Png, Color.White)
+            f.lstEffects.SelectedItem = "Text"
+            f.ctlText.TextFont = New Font(FontFamily.GenericSansSerif, 24, FontStyle.Bold)
+            f.ctlText.TextColor = Color.Black
+            f.ctlText.Text = "HH"
+            f.btnApply.PerformClick()
+            f.btnSave.PerformClick()
+            Dim b As Bitmap = Load(Path.Combine(dir, "t.png"))
+            Dim dark As Integer = 0
+            For x As Integer = 0 To 79
+                For y As Integer = 0 To 39
+                    If b.GetPixel(x, y).R < 100 Then dark += 1
+                Next
+            Next
+            Assert.True(dark > 100, dark.ToString())
+        End Using
+    End Sub
+
+End Class
