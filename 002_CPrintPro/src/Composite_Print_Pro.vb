@@ -2236,6 +2236,7 @@ Public Class Composite_Print_Pro
         'Check result
         If res = 0 Then
             'Something was wrong and the image was not resized
+            outImg.Dispose()
             Return Nothing
         End If
 

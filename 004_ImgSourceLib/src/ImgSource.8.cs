@@ -378,9 +378,7 @@ namespace ImgSourceLib
             {
                 // The rows are padded to 4 bytes; each is copied into a bitmap GDI+ owns, at its
                 // stride, and the native buffer is freed.
-                int stride = (int)width * 3;
-                if (stride % 4 != 0)
-                    stride += (4 - (stride % 4));
+                int stride = (int)Utils.GetStride(width * 3);
                 image = new Bitmap((int)width, (int)height, PixelFormat.Format24bppRgb);
                 BitmapData bData = image.LockBits(new Rectangle(0, 0, image.Width, image.Height), ImageLockMode.WriteOnly, image.PixelFormat);
                 byte[] row = new byte[stride];
