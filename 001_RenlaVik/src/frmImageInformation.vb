@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Lists the facts of the file at path. GDI+ formats are read as they are, so their own pixel
-''' format and resolution show; everything else is read through ImgSource.
+''' format and resolution show; everything else is read through ImgSource, whose bitmap holds
+''' only the file's width and height.
 ''' </summary>
 Public Class frmImageInformation
 
@@ -14,17 +15,21 @@ Public Class frmImageInformation
         AddFact("Modified", fi.LastWriteTime.ToString())
 
         Dim img As Image
+        Dim isGdiFormat As Boolean = True
         Select Case fi.Extension.ToUpper()
             Case ".GIF", ".TIF", ".JPG", ".JPEG", ".PNG", ".BMP"
                 img = Image.FromFile(path)
             Case Else
                 img = imgSource.ReadImage(path)
+                isGdiFormat = False
         End Select
         If img Is Nothing Then Exit Sub
         AddFact("Width", img.Width & " pixels")
         AddFact("Height", img.Height & " pixels")
-        AddFact("Bit depth", Image.GetPixelFormatSize(img.PixelFormat) & " bits per pixel")
-        AddFact("Resolution", img.HorizontalResolution & " x " & img.VerticalResolution & " dpi")
+        If isGdiFormat Then
+            AddFact("Bit depth", Image.GetPixelFormatSize(img.PixelFormat) & " bits per pixel")
+            AddFact("Resolution", img.HorizontalResolution & " x " & img.VerticalResolution & " dpi")
+        End If
         img.Dispose()
     End Sub
 

@@ -335,13 +335,14 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Updates the thumbnail's Tag and label, then every queue entry equal to the old path
-    ''' (case-insensitive), and finally reloads the whole folder.
+    ''' Updates the thumbnail's Tag and label, the previewed path, then every queue entry equal to
+    ''' the old path (case-insensitive), and finally reloads the whole folder.
     ''' </summary>
     Private Sub RenameImage(ByVal thumb As Control, ByVal fileName As String, ByVal newName As String)
         Dim newFileName As String = Path.Combine(Path.GetDirectoryName(fileName), newName)
         thumb.Tag = newFileName
         ThumbPanel1.SetLabel(thumb, newName)
+        If String.Compare(strImagePreview, fileName, True) = 0 Then strImagePreview = newFileName
 
         For index As Integer = 0 To Me.ListBox1.Items.Count - 1
             If String.Compare(CType(Me.ListBox1.Items(index), String), fileName, True) = 0 Then

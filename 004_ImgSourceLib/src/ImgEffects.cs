@@ -2472,11 +2472,11 @@ namespace ImgSourceLib
                 float Tiy = src[i+2];
 					
                 float T = Tgx+Tiy;
-                // D is the discriminant of the 2x2 eigenvalue equation. A negative value stops the
-                // rest of this row, leaving those pixels' tensors unchanged.
+                // D is the discriminant of the 2x2 eigenvalue equation; it is negative only by
+                // float rounding, so a negative value is taken as 0.
                 float D = T*T-4*(Tgx*Tiy-Tix*Tgy);
 					
-                if(D < 0) return;
+                if(D < 0) D = 0;
 					
                 D = (float)Math.Sqrt(D);
 					

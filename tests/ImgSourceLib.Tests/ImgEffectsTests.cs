@@ -33,10 +33,17 @@ public class ImgEffectsTests
     }
 
     [Fact]
-    public void ImageDenoising_KeepsUniformColour()
+    public void ImageDenoising_KeepsUniformColourAndFlatAreasBesideAHardEdge()
     {
         Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => Color.FromArgb(30, 120, 200));
         Bitmap res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, true);
         Assert.Equal(Color.FromArgb(30, 120, 200), res.GetPixel(4, 2));
+        // A dark square on a light ground: no streak may run out of its edges into the flat ground.
+        Color ground = Color.FromArgb(200, 180, 160);
+        img = ImgSourceTests.Fill(80, 60, (x, y) => x >= 20 && x < 50 && y >= 15 && y < 45 ? Color.FromArgb(30, 30, 40) : ground);
+        res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, true);
+        for (int y = 0; y < 60; y++)
+            for (int x = 56; x < 80; x++)
+                Assert.Equal(ground.ToArgb(), res.GetPixel(x, y).ToArgb());
     }
 }

@@ -41,6 +41,9 @@ Public Class ImageInformationTests
             d = Facts(tga)
             Assert.Equal("7 pixels", d("Width"))
             Assert.Equal("5 pixels", d("Height"))
+            ' The bitmap ReadImage decodes into holds no bit depth or resolution of the file.
+            Assert.False(d.ContainsKey("Bit depth"))
+            Assert.False(d.ContainsKey("Resolution"))
         Finally
             Directory.Delete(dir, True)
         End Try

@@ -139,11 +139,15 @@ Public Class ProgramTests
             Dim p As String = Path.Combine(pics, "a.jpg")
             f.ListBox1.Items.AddRange(New Object() {p, Path.Combine(pics, "b.png"), p})
             Dim th As Panel = Thumb(p)
+            Run(f, "ThumbPanel1_Thumbnail_SingleClicked", th, Left)
             File.Move(p, Path.Combine(pics, "z.jpg"))
             Run(f, "RenameImage", th, p, "z.jpg")
             Dim z As String = Path.Combine(pics, "z.jpg")
             Assert.Equal(z, th.Tag)
             Assert.Equal(New Object() {z, Path.Combine(pics, "b.png"), z}, f.ListBox1.Items.Cast(Of Object)().ToArray())
+            ' Deleting the renamed file blanks its preview.
+            Run(f, "RemoveImageFromGallery", z)
+            Assert.Null(f.ImageBox1.Image)
         End Using
     End Sub
 
