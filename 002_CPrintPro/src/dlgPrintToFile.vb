@@ -52,7 +52,6 @@ Public Class dlgPrintToFile
         cmbTiffCompression.Items.AddRange(New Object() {"none", "RLE", "LZW"})
         cmbTiffCompression.SelectedIndex = 2
         btnOK.Text = "OK"
-        btnOK.DialogResult = DialogResult.OK
         btnOK.SetBounds(160, 280, 75, 23)
         btnCancel.Text = "Cancel"
         btnCancel.DialogResult = DialogResult.Cancel
@@ -83,10 +82,13 @@ Public Class dlgPrintToFile
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        ' Without a folder the pages have nowhere to go, so the dialog stays open.
+        ' Without a folder the pages have nowhere to go, so the dialog stays open while one is
+        ' picked. OK carries no DialogResult of its own: on Mono, a result set before the folder
+        ' browser runs ends this dialog with Cancel.
         If dlgFolderBr.SelectedPath = "" Then
-            Me.DialogResult = DialogResult.None
             btnBrowse.PerformClick()
+        Else
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 End Class
