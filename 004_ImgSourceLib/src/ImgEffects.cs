@@ -2483,9 +2483,11 @@ namespace ImgSourceLib
                 a = 0.5f*(T-D);
                 b = 0.5f*(T+D);
 					
-                // d and c are the angles of the eigenvectors for b and a.
-                d = (float)Math.Atan2(b-Tgx,Tix);
-                c = (float)Math.Atan2(a-Tgx,Tix);
+                // d and c are the angles of the eigenvectors for b and a, which stand at right
+                // angles. d comes from the tensor's entries, so it stays defined where the
+                // gradient lies along an axis.
+                d = 0.5f*(float)Math.Atan2(2*Tix,Tgx-Tiy);
+                c = d+(float)Math.PI/2;
 					
                 e = (float)Math.Cos(d);
                 f = (float)Math.Sin(d);

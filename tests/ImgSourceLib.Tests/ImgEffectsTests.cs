@@ -38,12 +38,15 @@ public class ImgEffectsTests
         Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => Color.FromArgb(30, 120, 200));
         Bitmap res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, true);
         Assert.Equal(Color.FromArgb(30, 120, 200), res.GetPixel(4, 2));
-        // A dark square on a light ground: no streak may run out of its edges into the flat ground.
-        Color ground = Color.FromArgb(200, 180, 160);
-        img = ImgSourceTests.Fill(80, 60, (x, y) => x >= 20 && x < 50 && y >= 15 && y < 45 ? Color.FromArgb(30, 30, 40) : ground);
-        res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, true);
-        for (int y = 0; y < 60; y++)
-            for (int x = 56; x < 80; x++)
-                Assert.Equal(ground.ToArgb(), res.GetPixel(x, y).ToArgb());
+        // A dark square on a light ground: no streak may run out of or across its edges, so
+        // everything 6 pixels or more from an edge keeps its colour.
+        Color ground = Color.FromArgb(200, 180, 160), square = Color.FromArgb(30, 30, 40);
+        System.Func<int, int, int> inside = (x, y) => System.Math.Min(System.Math.Min(x - 50, 120 - x), System.Math.Min(y - 40, 110 - y));
+        img = ImgSourceTests.Fill(200, 150, (x, y) => inside(x, y) >= 0 ? square : ground);
+        res = (Bitmap)fx.ImageDenoising(img, 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, false);
+        for (int y = 0; y < 150; y++)
+            for (int x = 0; x < 200; x++)
+                if (System.Math.Abs(inside(x, y)) >= 6)
+                    Assert.Equal((inside(x, y) > 0 ? square : ground).ToArgb(), res.GetPixel(x, y).ToArgb());
     }
 }
