@@ -98,16 +98,14 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// pPal is declared as a ref to a managed array. That marshals a pointer to an array
-		/// pointer, not a flat palette buffer, so it is not interchangeable with the IntPtr
-		/// palettes used by the other readers.
+		/// pPal is the caller's palette array, passed as the flat buffer that the native side fills.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_InitReadBMPLines" )]
 		private static extern IntPtr IS40_InitReadBMPLines( 
 			IntPtr hSource, 
 			ref uint puWidth, 
 			ref uint puHeight,
-			ref RGBQuad[]  pPal
+			[Out] RGBQuad[]  pPal
 			);
 
 		/// <summary>
@@ -2111,14 +2109,13 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// puSleepTicks is passed by value here, not by reference, so no delay is returned through
-		/// it.
+		/// puSleepTicks is passed by reference, so the frame's delay is returned through it.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_AnimatedGIFRenderNextFrame" )]
 		private static extern bool IS40_AnimatedGIFRenderNextFrame( 
 			IntPtr hGIFAni, 
 			IntPtr pOutput, 
-			uint puSleepTicks, 
+			ref uint puSleepTicks, 
 			uint uFlags 
 			);
 
