@@ -1207,9 +1207,18 @@ namespace ImgSourceLib
 			);
             
 		/// <summary>
-		/// The *2 text functions take a LOGFONT-style struct by reference. Here it is declared as
-		/// ref Font, which is a managed class, so it does not marshal as a native struct.
+		/// The native ANSI LOGFONT that the *2 text functions read; Font.ToLogFont fills it. Being a
+		/// class, it is passed by value and the native side gets a pointer to it.
 		/// </summary>
+		[StructLayout(LayoutKind.Sequential, CharSet=CharSet.Ansi)]
+		public class LOGFONT
+		{
+			public int lfHeight, lfWidth, lfEscapement, lfOrientation, lfWeight;
+			public byte lfItalic, lfUnderline, lfStrikeOut, lfCharSet, lfOutPrecision, lfClipPrecision, lfQuality, lfPitchAndFamily;
+			[MarshalAs(UnmanagedType.ByValTStr, SizeConst=32)]
+			public string lfFaceName;
+		}
+
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_DrawSmoothTextOnRGB2" )]
 		private static extern bool IS40_DrawSmoothTextOnRGB2( 
 			IntPtr  pRGB,  
@@ -1217,7 +1226,7 @@ namespace ImgSourceLib
 			uint    uHeight,  
 			uint    uRowStride, 
 			[MarshalAs( UnmanagedType.LPStr ) ] string  pText, 
-			ref Font  pLogFont, 
+			[In] LOGFONT  pLogFont, 
 			uint    uSmoothingFactor, 
 			ref Rectangle  pTextRect,  
 			uint    uDrawFlags, 
@@ -1249,7 +1258,7 @@ namespace ImgSourceLib
 			uint    uHeight,
 			uint    uRowStride,
 			[MarshalAs( UnmanagedType.LPStr ) ] string  pText,
-			ref Font  pLogFont,
+			[In] LOGFONT  pLogFont,
 			uint    uSmoothingFactor,
 			ref Rectangle  pTextRect,
 			uint    uDrawFlags,
@@ -1282,7 +1291,7 @@ namespace ImgSourceLib
 			uint height,
 			uint uRowStride,
 			[MarshalAs( UnmanagedType.LPStr ) ] string  drawText,
-			ref Font pLogFont,
+			[In] LOGFONT pLogFont,
 			ref Rectangle pTextRect,
 			uint uDrawFlags,
 			uint uFlags,
@@ -1317,7 +1326,7 @@ namespace ImgSourceLib
 			uint height,
 			uint uRowStride,
 			[MarshalAs( UnmanagedType.LPStr ) ] string  drawText,
-			ref Font pLogFont,
+			[In] LOGFONT pLogFont,
 			ref Rectangle pTextRect,
 			uint uDrawFlags,
 			uint uFlags,
@@ -1348,7 +1357,7 @@ namespace ImgSourceLib
 			uint uHeight, 
 			uint uRowStride, 
 			[MarshalAs( UnmanagedType.LPStr ) ] string  pText, 
-			ref Font   pLogFont, 
+			[In] LOGFONT   pLogFont, 
 			ref Rectangle textRect, 
 			uint uDrawFlags, 
 			uint uFlags, 
@@ -1377,7 +1386,7 @@ namespace ImgSourceLib
 			uint uHeight, 
 			uint uRowStride, 
 			[MarshalAs( UnmanagedType.LPStr ) ] string  pText, 
-			ref Font	pLogFont, 
+			[In] LOGFONT	pLogFont, 
 			ref Rectangle textRect, 
 			uint uDrawFlags, 
 			uint uFlags, 
@@ -1588,7 +1597,7 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetTextLineSize2" )]
 		private static extern bool IS40_GetTextLineSize2( 
 			[MarshalAs( UnmanagedType.LPStr ) ] string  drawText,  
-			ref Font pLogFont, 
+			[In] LOGFONT pLogFont, 
 			ref Rectangle  pTextRect,  
 			uint    uDrawFlags, 
 			uint    uFlags, 
