@@ -21,15 +21,15 @@ namespace ImgSourceLib
                                               ImageLockMode.ReadWrite, dst.PixelFormat);
             IntPtr hDst = dstData.Scan0;
 
-            // The source must be a Bitmap, or the cast throws. It is locked in its own pixel
-            // format, so the native code reads the HSL data exactly as stored.
+            // The source must be a Bitmap, or the cast throws. It is locked read-only as 24bpp,
+            // whatever its own format, so its rows have the layout and stride of the destination's.
             BitmapData srcData = ((Bitmap)src).LockBits(new Rectangle(0, 0, src.Width, src.Height),
-                                                        ImageLockMode.ReadWrite, src.PixelFormat);
+                                                        ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
             IntPtr hSrc = srcData.Scan0;
 
-            // Only the destination stride is passed, so the native routine derives the source row
-            // layout from width and height alone. GDI+ pads each row to a multiple of 4 bytes; for
-            // example, a 24bpp image 10 pixels wide has a stride of 32, not 30.
+            // Only the destination stride is passed, so the native routine reads the source rows
+            // with it too. GDI+ pads each row to a multiple of 4 bytes; for example, a 24bpp image
+            // 10 pixels wide has a stride of 32, not 30.
             bool ret = IS40_HSLToRGB(hSrc, (uint)src.Width, (uint)src.Height, (uint)dstData.Stride, hDst);
 
             // Both locks are released before the result is checked, so a failed conversion still
@@ -65,7 +65,7 @@ namespace ImgSourceLib
             IntPtr hDst = dstData.Scan0;
 
             BitmapData srcData = ((Bitmap)src).LockBits(new Rectangle(0, 0, src.Width, src.Height),
-                                                        ImageLockMode.ReadWrite, src.PixelFormat);
+                                                        ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
             IntPtr hSrc = srcData.Scan0;
 
             // Only the destination stride is passed here, as in HSLToRGB.
