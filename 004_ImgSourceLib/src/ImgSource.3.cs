@@ -65,10 +65,10 @@ namespace ImgSourceLib
                                                  hDst, outStride,
                                                  flags);
 
-            // The output palette is never set, so the 8bpp result keeps the default palette GDI+
-            // creates for new indexed bitmaps.
             dst.UnlockBits(dstData);
             ((Bitmap)src).UnlockBits(srcData);
+            // The 8bpp result gets a gray palette, so each index shows as its own gray level.
+            if (PF == PixelFormat.Format8bppIndexed) Utils.SetGrayPalette(dst);
 
             if (ret) return dst;
             else return null;
@@ -105,6 +105,7 @@ namespace ImgSourceLib
 
             dst.UnlockBits(dstData);
             ((Bitmap)src).UnlockBits(srcData);
+            if (PF == PixelFormat.Format8bppIndexed) Utils.SetGrayPalette(dst);
 
             if (ret) return dst;
             else return null;

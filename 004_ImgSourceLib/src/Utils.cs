@@ -181,6 +181,18 @@ namespace ImgSourceLib
 			}
 			return quad;
 		}
+
+		/// <summary>
+		/// Gives an 8-bit indexed image a gray palette: entry i is the gray level i.
+		/// </summary>
+		public static void SetGrayPalette (Image img)
+		{
+			ColorPalette	pal = img.Palette;
+
+			for (int i=0;i<pal.Entries.GetLength(0);i++)
+				pal.Entries[i] = Color.FromArgb (i, i, i);
+			img.Palette = pal;
+		}
 		
 	}
 }
