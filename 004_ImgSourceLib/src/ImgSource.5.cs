@@ -157,9 +157,9 @@ public partial class ImgSource
 
             if (bottomImg.PixelFormat == PixelFormat.Format8bppIndexed)
             {
-                // With an 8-bit bottom image the blend only runs when Equals reports the two
-                // palettes equal; otherwise the result is false and nothing is drawn.
-                if (bottomImg.Palette.Entries.Equals(topImg.Palette.Entries))
+                // With an 8-bit bottom image the blend only runs when the two palettes hold the
+                // same colours; otherwise the result is false and nothing is drawn.
+                if (System.Linq.Enumerable.SequenceEqual(bottomImg.Palette.Entries, topImg.Palette.Entries))
                 {
                     b = IS40_OverlayImage8BitAlpha( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, xPos, yPos, (uint)topImg.Palette.Entries.GetLength(0),topImg.Palette.Entries, flags);
                 }
@@ -229,8 +229,15 @@ public partial class ImgSource
 			((Bitmap)bottomImg_32).UnlockBits(bottomBmpData);
 			((Bitmap)topImg_24).UnlockBits(topBmpData);
 
-            // The converted images are disposed here, so the caller only receives the success
-            // flag.
+            // The blend was made in the converted copy, so it is copied back into the caller's
+            // bottom image before the converted images are disposed.
+            if (b)
+            {
+                Graphics g = Graphics.FromImage(bottomImg);
+                g.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy;
+                g.DrawImage(bottomImg_32, new Rectangle(0, 0, bottomImg.Width, bottomImg.Height));
+                g.Dispose();
+            }
             topImg_24.Dispose();
             bottomImg_32.Dispose();
 
@@ -259,7 +266,14 @@ public partial class ImgSource
 			((Bitmap)bottomImg_24).UnlockBits(bottomBmpData);
 			((Bitmap)topImg_24).UnlockBits(topBmpData);
 
-            // The 24 bpp images created above are disposed before returning.
+            // The overlay was made in the 24 bpp copy, so it is copied back into the caller's
+            // bottom image; the 24 bpp images created above are disposed before returning.
+            if (b)
+            {
+                Graphics g = Graphics.FromImage(bottomImg);
+                g.DrawImage(bottomImg_24, new Rectangle(0, 0, bottomImg.Width, bottomImg.Height));
+                g.Dispose();
+            }
             topImg_24.Dispose();
             bottomImg_24.Dispose();
 
