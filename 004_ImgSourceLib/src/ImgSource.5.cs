@@ -401,14 +401,16 @@ public partial class ImgSource
 		// Generate a fresh PAX ID tag
         public bool MakePAXID(string seedString1, string seedString2, out byte[] outID)
         {
-            IntPtr outIDPtr = new IntPtr();
+            // The engine writes the generated ID, always 128 bytes, into memory allocated here,
+            // which is copied out and freed.
+            IntPtr outIDPtr = Marshal.AllocHGlobal(128);
 
-            // The generated ID is always copied as 128 bytes.
             byte[] outIDArray = new byte[128];
 
             bool b = IS40_MakePAXID(seedString1, seedString2, outIDPtr);
 
             System.Runtime.InteropServices.Marshal.Copy(outIDPtr, outIDArray, 0, 128);
+            Marshal.FreeHGlobal(outIDPtr);
             outID = outIDArray;
             return b;
         }
@@ -464,26 +466,27 @@ public partial class ImgSource
 
 			    try
 			    {
-			        // This Bitmap only wraps the engine's buffer; the copy made from it on the
-			        // next line owns its own pixels, so the wrapper can be disposed straight away.
+			        // This Bitmap only wraps the engine's buffer; the copy made from it owns its own
+			        // pixels, so the wrapper can be disposed and the buffer freed straight away.
 			        img = new Bitmap( (int)width, (int)height, (int)dib_stride, _pixFormat, data);
+                    // The palette the engine wrote into the pinned array during the read is set on
+                    // the wrapper, so that the copy takes its colours from it.
+                    img.Palette = Utils.RGBQuadToPalette(_palette);
                     bmp2 = new Bitmap((Image)img);
-                    // The palette is applied to the copy because the engine wrote it into the
-                    // pinned array during the read.
-                    bmp2.Palette = Utils.RGBQuadToPalette(_palette);
                     img.Dispose();
 			    }
 			    catch
 			    {
 			        bmp2 = null;
 			    }
+			    Marshal.FreeHGlobal(data);
             }
             else
             {
                 bmp2 = null;
             }
 			
-            // The pin is released only after the palette has been read into the copy; the array
+            // The pin is released only after the palette has been read into the bitmap; the array
             // must stay pinned for the whole native read.
             pinnedPalette.Free();
             CloseSource(om);
@@ -568,6 +571,7 @@ public partial class ImgSource
             {
                 bmp2 = null;
             }
+            Marshal.FreeHGlobal(data);
 
             CloseSource(om);
 
@@ -607,6 +611,7 @@ public partial class ImgSource
             {
                 bmp2 = null;
             }
+            Marshal.FreeHGlobal(data);
 
             CloseSource(om);
 
@@ -927,8 +932,7 @@ public partial class ImgSource
         // Clear all resources created by AddPNGOutputText()
         public bool ClearPNGOutputText()
         {
-            // This calls ClearPNGInputText, so it runs the same engine call as that method.
-            return ClearPNGInputText();
+            return IS40_ClearPNGOutputText();
         }        
         // Copies all metadata captured when loading image to output metadata, which allows it to be written back
         public void CopyPNGInputMetadataToOutputMetadata()
@@ -955,7 +959,8 @@ public partial class ImgSource
         }
         // Retrieve a key/string pair from the input
         // returned compression flag will be 0 for uncompressed, otherwise the return will contain the compression value that is used to hold both strings
-        public bool GetPNGInputText(UInt32 index, string key, string text, ref UInt32 compression)
+        // key and text receive the strings, up to the capacity the caller gives them
+        public bool GetPNGInputText(UInt32 index, System.Text.StringBuilder key, System.Text.StringBuilder text, ref UInt32 compression)
         {
             return IS40_GetPNGInputText( index, key, text, ref compression);
         }        

@@ -728,14 +728,14 @@ namespace ImgSourceLib
             IntPtr TIFFTagPtr = IntPtr.Zero;
             UInt32 dataByteCount = 0;
 
-            Boolean getStatus = IS40_GetTIFFBinaryTag(srcMgr.objManager, frameIdx, (UInt32)tiffTagID, TIFFTagPtr, ref dataByteCount, flags);
+            Boolean getStatus = IS40_GetTIFFBinaryTag(srcMgr.objManager, frameIdx, (UInt32)tiffTagID, ref TIFFTagPtr, ref dataByteCount, flags);
 
             CloseSource(srcMgr);
 
             if (getStatus)
             {
                 varData = new byte[dataByteCount];
-                // The pointer passed to the native call is a local that starts as zero.
+                // The native call set the pointer to the tag's bytes.
                 Marshal.Copy(TIFFTagPtr, varData, 0, (Int32)dataByteCount);
                 return varData;
             }

@@ -3108,8 +3108,8 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetPAXInputTag" )]
 		private static extern bool IS40_GetPAXInputTag( 
 			uint  uIndex,
-			IntPtr  pName,  
-			IntPtr  phData, 
+			ref IntPtr  pName,  
+			ref IntPtr  phData, 
 			ref uint  puDataLen 
 			);
 
@@ -3363,7 +3363,7 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_ExportPSDResourceBlock" )]
 		private static extern bool IS40_ExportPSDResourceBlock( 
 			IntPtr hPSDMgr,  
-			IntPtr phData,  
+			ref IntPtr phData,  
 			ref uint puDataLen,  
 			uint uFlags 
 			);
@@ -3393,9 +3393,9 @@ namespace ImgSourceLib
 		private static extern bool IS40_GetPSDResource( 
 			IntPtr  hPSDMgr,  
 			IntPtr  resID, 
-			IntPtr  phData,  
+			ref IntPtr  phData,  
 			ref uint puDataLen,  
-			IntPtr  phDesc,  
+			ref IntPtr  phDesc,  
 			ref uint puDescLen,  
 			uint    uFlags 
 			);
@@ -3403,7 +3403,7 @@ namespace ImgSourceLib
 		[DllImport("_ISource40.dll", EntryPoint="_IS40_GetPSDResourceList")]
 		private static extern bool IS40_GetPSDResourceList( 
 			IntPtr  hPSDMgr, 
-			IntPtr  pU16Items, 
+			ref IntPtr  pU16Items, 
 			ref uint puItemCount,  
 			uint    uFlags 
 			);
@@ -3480,14 +3480,14 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// pKey and pText are in-only strings, so text the native side writes into them is not
-		/// returned.
+		/// The native side writes the key and text into pKey and pText, so each StringBuilder's
+		/// capacity must be set before the call.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetPNGInputText" )]
 		private static extern bool IS40_GetPNGInputText( 
 			uint uIndex,
-			[MarshalAs( UnmanagedType.LPStr ) ] string  pKey, 
-			[MarshalAs( UnmanagedType.LPStr ) ] string  pText, 
+			[MarshalAs( UnmanagedType.LPStr ) ] StringBuilder  pKey, 
+			[MarshalAs( UnmanagedType.LPStr ) ] StringBuilder  pText, 
 			ref uint puCompression 
 			);
 
@@ -3780,7 +3780,7 @@ namespace ImgSourceLib
 			IntPtr hSource,  
 			uint   uFrameIdx, 
 			uint   uTiffTagID, 
-			IntPtr phData,  
+			ref IntPtr phData,  
 			ref uint  puDataLen, 
 			uint   uFlags 
 			);
