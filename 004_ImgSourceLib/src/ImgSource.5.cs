@@ -338,7 +338,7 @@ public partial class ImgSource
 		    IntPtr dataPtr = new IntPtr();
 		    IntPtr namePtr = new IntPtr();
 
-            bool b = IS40_GetPAXInputTag(index, namePtr, dataPtr, ref dataSize);
+            bool b = IS40_GetPAXInputTag(index, ref namePtr, ref dataPtr, ref dataSize);
 
             // On false, name and data are left as the caller passed them.
             if (b == false)
@@ -369,13 +369,17 @@ public partial class ImgSource
         {
             UInt32 flags = 0;
             UInt32 numEntries = 0;
-            IntPtr data = new IntPtr();
+            // The engine writes up to 256 entries into this pinned array.
+            RGBQuad[] pal = new RGBQuad[256];
+            GCHandle pinnedPalette = GCHandle.Alloc(pal, GCHandleType.Pinned);
+            IntPtr data = pinnedPalette.AddrOfPinnedObject();
             
             ObjManager om = OpenFileSource( fileName );
 
             bool b = IS40_GetPAXPalette(om.objManager, password, ref numEntries, data, flags);
 
             CloseSource(om);
+            pinnedPalette.Free();
 
             if (b)
             {
@@ -383,14 +387,14 @@ public partial class ImgSource
                 RGBQuad[] clr = new RGBQuad[numEntries];
                 try
                 {
-                    Marshal.PtrToStructure(data, clr);
+                    Array.Copy(pal, clr, numEntries);
                     ColorPalette palette = Utils.RGBQuadToPalette(clr);
 
                     return palette;
                 }
                 catch ( Exception ex)
                 {
-                    // A marshalling failure yields null, the same as a failed engine call.
+                    // A count beyond the 256 entries yields null, the same as a failed engine call.
                     return null;
                 }
             }
@@ -686,9 +690,9 @@ public partial class ImgSource
 
             if (data != System.IntPtr.Zero)
             {
-                // Same 4-byte row padding as the other readers; at 1 bpp, width 20 gives 20 / 8 =
-                // 2 bytes, padded to 4.
-                dib_stride = ((bitsDepth * width) / 8);
+                // Same 4-byte row padding as the other readers; at 1 bpp, width 20 gives
+                // (20 + 7) / 8 = 3 bytes, padded to 4.
+                dib_stride = ((bitsDepth * width + 7) / 8);
                 if ((dib_stride % 4) != 0)
                 {
                      dib_stride += (4 - (dib_stride % 4)); 
@@ -713,8 +717,8 @@ public partial class ImgSource
                 try 
                 {
                     img = new Bitmap((int)width, (int)height, (int)dib_stride, _pixFormat, data);
+                    img.Palette = Utils.RGBQuadToPalette(_palette);
                     bmp2 = new Bitmap((Image)img);
-                    bmp2.Palette = Utils.RGBQuadToPalette(_palette);
                     img.Dispose();
 
                 }
@@ -722,6 +726,7 @@ public partial class ImgSource
                 {
                     bmp2 = null;
                 }
+                Marshal.FreeHGlobal(data);
 
             }
             else
@@ -806,7 +811,7 @@ public partial class ImgSource
             IntPtr data = IntPtr.Zero;
 	        UInt32 dataSize = 0;
 
-            bool b = IS40_ExportPSDResourceBlock( psdDst.hnd, data, ref dataSize, flags);
+            bool b = IS40_ExportPSDResourceBlock( psdDst.hnd, ref data, ref dataSize, flags);
             if (b)
             {   
                 // dataSize reported by the engine sets the length of the returned block; null
@@ -850,7 +855,7 @@ public partial class ImgSource
 	        IntPtr descrPtr = IntPtr.Zero;
 
 	        // On failure the caller's arrays are left unchanged.
-	        bool b = IS40_GetPSDResource(psdMgr.hnd, resID, dataPtr, ref dataSize, descrPtr, ref descrSize, flags);
+	        bool b = IS40_GetPSDResource(psdMgr.hnd, resID, ref dataPtr, ref dataSize, ref descrPtr, ref descrSize, flags);
 	        if (!b)
 	        {
 		        return false;
@@ -870,7 +875,7 @@ public partial class ImgSource
             UInt32 resCount = 0;
 
             IntPtr resIDs = IntPtr.Zero;
-            bool b = IS40_GetPSDResourceList(psdMgr.hnd, resIDs, ref resCount, flags);
+            bool b = IS40_GetPSDResourceList(psdMgr.hnd, ref resIDs, ref resCount, flags);
             if (!b)
             {
                 return null;

@@ -139,8 +139,8 @@ namespace ImgSourceLib
             {
                 UInt32 bytesWidth = 0;
                 // Rows are padded to a 4-byte stride; for example 10 pixels at 24bpp give 30
-                // bytes, padded to 32.
-                bytesWidth = width * (UInt32)bitsPerPixel / 8;
+                // bytes, padded to 32, and 10 pixels at 1bpp give 2 bytes, padded to 4.
+                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));
@@ -185,13 +185,13 @@ namespace ImgSourceLib
                     // This bitmap only wraps the native buffer and does not own it, so it is
                     // copied before the buffer can go away.
                     Bitmap imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
+                    // The file's palette is set before the copy, so that the copy takes an
+                    // indexed image's colours from it.
+                    imageTemp.Palette = Utils.RGBQuadToPalette(palette);
 
                     // Create a new bitmap and its graphics to be returned to the user 
                     // so that the buffer can be released
                     image = new Bitmap(imageTemp);
-                    // Setting a palette on a non-indexed bitmap throws, and the catch then turns
-                    // the whole result into null.
-                    image.Palette = Utils.RGBQuadToPalette(palette);
 
                     imageTemp.Dispose();
                 }
@@ -199,6 +199,7 @@ namespace ImgSourceLib
                 {
                     image = null;
                 }
+                Marshal.FreeHGlobal(buffer);
 
                 CloseSource(srcMgr);
                 return image;
@@ -293,7 +294,7 @@ namespace ImgSourceLib
             if (buffer != IntPtr.Zero)
             {
                 UInt32 bytesWidth = 0;
-                bytesWidth = width * (UInt32)bitsPerPixel / 8;
+                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));
@@ -340,6 +341,7 @@ namespace ImgSourceLib
                 {
                     image = null;
                 }
+                Marshal.FreeHGlobal(buffer);
             }
             else
                 image = null;
@@ -514,17 +516,18 @@ namespace ImgSourceLib
             try
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
+                ColorPalette colorPal = Utils.RGBQuadToPalette(palette);
+                // RGBQuadToPalette returns null only when the helper bitmap exposes no palette, in
+                // which case the image keeps its default palette. It is set before the copy, so
+                // that the copy takes an indexed image's colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
 
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-                ColorPalette colorPal = Utils.RGBQuadToPalette(palette);
-                // RGBQuadToPalette returns null only when the helper bitmap exposes no palette, in
-                // which case the copy keeps its default palette.
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -532,6 +535,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
@@ -664,14 +668,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -679,6 +685,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
             return image;
@@ -811,7 +818,7 @@ namespace ImgSourceLib
             //------------------------------------------
             // Calculate the width in bytes
             //------------------------------------------
-            bytesWidth = bitsPerPixel * width / 8;
+            bytesWidth = (bitsPerPixel * width + 7) / 8;
             if ((bytesWidth % 4) != 0)
                 bytesWidth = bytesWidth + (4 - (bytesWidth % 4));
 
@@ -846,14 +853,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-                
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -861,6 +870,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
@@ -1090,7 +1100,7 @@ namespace ImgSourceLib
             //------------------------------------------
             // Calculate the width in bytes
             //------------------------------------------
-            bytesWidth = bitsPerPixel * width / 8;
+            bytesWidth = (bitsPerPixel * width + 7) / 8;
             if ((bytesWidth % 4) != 0)
                 bytesWidth = bytesWidth + (4 - (bytesWidth % 4));
 
@@ -1126,14 +1136,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -1141,6 +1153,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
