@@ -70,10 +70,10 @@ namespace ImgSourceLib
             IS40_PNGGetLastBackground(ref i,ref r,ref g,ref b,ref a);
 
             Color clr= new Color();
-            // A nonzero alpha yields gray with that alpha, and the red, green and blue values are
-            // dropped.
+            // A nonzero gray value comes back in the alpha byte, the byte PNGSetDefBackground
+            // passes as gray, along with the red, green and blue values.
             if (a != 0)
-                clr = Color.FromArgb((Int32)a, Color.Gray);
+                clr = Color.FromArgb((Int32)a, (Int32)r, (Int32)g, (Int32)b);
             else
                 clr = Color.FromArgb((Int32)r, (Int32)g, (Int32)b);
 
@@ -1015,8 +1015,11 @@ namespace ImgSourceLib
             flags = 0;
             if (tiffTW != null)
             {
+                // The writer may still write to the destination while it is destroyed, so the
+                // destination is closed after it.
+                Boolean status = IS40_DestroyTIFFWriter_TW(tiffTW.hnd, flags);
                 CloseDest(tiffTW.Mgr);
-                return IS40_DestroyTIFFWriter_TW(tiffTW.hnd, flags);
+                return status;
             }
             return false;
         }
