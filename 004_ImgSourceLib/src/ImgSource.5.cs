@@ -157,9 +157,9 @@ public partial class ImgSource
 
             if (bottomImg.PixelFormat == PixelFormat.Format8bppIndexed)
             {
-                // With an 8-bit bottom image the blend only runs when Equals reports the two
-                // palettes equal; otherwise the result is false and nothing is drawn.
-                if (bottomImg.Palette.Entries.Equals(topImg.Palette.Entries))
+                // With an 8-bit bottom image the blend only runs when the two palettes hold the
+                // same colours; otherwise the result is false and nothing is drawn.
+                if (System.Linq.Enumerable.SequenceEqual(bottomImg.Palette.Entries, topImg.Palette.Entries))
                 {
                     b = IS40_OverlayImage8BitAlpha( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, xPos, yPos, (uint)topImg.Palette.Entries.GetLength(0),topImg.Palette.Entries, flags);
                 }
@@ -229,8 +229,15 @@ public partial class ImgSource
 			((Bitmap)bottomImg_32).UnlockBits(bottomBmpData);
 			((Bitmap)topImg_24).UnlockBits(topBmpData);
 
-            // The converted images are disposed here, so the caller only receives the success
-            // flag.
+            // The blend was made in the converted copy, so it is copied back into the caller's
+            // bottom image before the converted images are disposed.
+            if (b)
+            {
+                Graphics g = Graphics.FromImage(bottomImg);
+                g.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy;
+                g.DrawImage(bottomImg_32, new Rectangle(0, 0, bottomImg.Width, bottomImg.Height));
+                g.Dispose();
+            }
             topImg_24.Dispose();
             bottomImg_32.Dispose();
 
@@ -259,7 +266,14 @@ public partial class ImgSource
 			((Bitmap)bottomImg_24).UnlockBits(bottomBmpData);
 			((Bitmap)topImg_24).UnlockBits(topBmpData);
 
-            // The 24 bpp images created above are disposed before returning.
+            // The overlay was made in the 24 bpp copy, so it is copied back into the caller's
+            // bottom image; the 24 bpp images created above are disposed before returning.
+            if (b)
+            {
+                Graphics g = Graphics.FromImage(bottomImg);
+                g.DrawImage(bottomImg_24, new Rectangle(0, 0, bottomImg.Width, bottomImg.Height));
+                g.Dispose();
+            }
             topImg_24.Dispose();
             bottomImg_24.Dispose();
 
@@ -324,7 +338,7 @@ public partial class ImgSource
 		    IntPtr dataPtr = new IntPtr();
 		    IntPtr namePtr = new IntPtr();
 
-            bool b = IS40_GetPAXInputTag(index, namePtr, dataPtr, ref dataSize);
+            bool b = IS40_GetPAXInputTag(index, ref namePtr, ref dataPtr, ref dataSize);
 
             // On false, name and data are left as the caller passed them.
             if (b == false)
@@ -355,13 +369,17 @@ public partial class ImgSource
         {
             UInt32 flags = 0;
             UInt32 numEntries = 0;
-            IntPtr data = new IntPtr();
+            // The engine writes up to 256 entries into this pinned array.
+            RGBQuad[] pal = new RGBQuad[256];
+            GCHandle pinnedPalette = GCHandle.Alloc(pal, GCHandleType.Pinned);
+            IntPtr data = pinnedPalette.AddrOfPinnedObject();
             
             ObjManager om = OpenFileSource( fileName );
 
             bool b = IS40_GetPAXPalette(om.objManager, password, ref numEntries, data, flags);
 
             CloseSource(om);
+            pinnedPalette.Free();
 
             if (b)
             {
@@ -369,14 +387,14 @@ public partial class ImgSource
                 RGBQuad[] clr = new RGBQuad[numEntries];
                 try
                 {
-                    Marshal.PtrToStructure(data, clr);
+                    Array.Copy(pal, clr, numEntries);
                     ColorPalette palette = Utils.RGBQuadToPalette(clr);
 
                     return palette;
                 }
                 catch ( Exception ex)
                 {
-                    // A marshalling failure yields null, the same as a failed engine call.
+                    // A count beyond the 256 entries yields null, the same as a failed engine call.
                     return null;
                 }
             }
@@ -387,14 +405,16 @@ public partial class ImgSource
 		// Generate a fresh PAX ID tag
         public bool MakePAXID(string seedString1, string seedString2, out byte[] outID)
         {
-            IntPtr outIDPtr = new IntPtr();
+            // The engine writes the generated ID, always 128 bytes, into memory allocated here,
+            // which is copied out and freed.
+            IntPtr outIDPtr = Marshal.AllocHGlobal(128);
 
-            // The generated ID is always copied as 128 bytes.
             byte[] outIDArray = new byte[128];
 
             bool b = IS40_MakePAXID(seedString1, seedString2, outIDPtr);
 
             System.Runtime.InteropServices.Marshal.Copy(outIDPtr, outIDArray, 0, 128);
+            Marshal.FreeHGlobal(outIDPtr);
             outID = outIDArray;
             return b;
         }
@@ -450,26 +470,27 @@ public partial class ImgSource
 
 			    try
 			    {
-			        // This Bitmap only wraps the engine's buffer; the copy made from it on the
-			        // next line owns its own pixels, so the wrapper can be disposed straight away.
+			        // This Bitmap only wraps the engine's buffer; the copy made from it owns its own
+			        // pixels, so the wrapper can be disposed and the buffer freed straight away.
 			        img = new Bitmap( (int)width, (int)height, (int)dib_stride, _pixFormat, data);
+                    // The palette the engine wrote into the pinned array during the read is set on
+                    // the wrapper, so that the copy takes its colours from it.
+                    img.Palette = Utils.RGBQuadToPalette(_palette);
                     bmp2 = new Bitmap((Image)img);
-                    // The palette is applied to the copy because the engine wrote it into the
-                    // pinned array during the read.
-                    bmp2.Palette = Utils.RGBQuadToPalette(_palette);
                     img.Dispose();
 			    }
 			    catch
 			    {
 			        bmp2 = null;
 			    }
+			    Marshal.FreeHGlobal(data);
             }
             else
             {
                 bmp2 = null;
             }
 			
-            // The pin is released only after the palette has been read into the copy; the array
+            // The pin is released only after the palette has been read into the bitmap; the array
             // must stay pinned for the whole native read.
             pinnedPalette.Free();
             CloseSource(om);
@@ -554,6 +575,7 @@ public partial class ImgSource
             {
                 bmp2 = null;
             }
+            Marshal.FreeHGlobal(data);
 
             CloseSource(om);
 
@@ -593,6 +615,7 @@ public partial class ImgSource
             {
                 bmp2 = null;
             }
+            Marshal.FreeHGlobal(data);
 
             CloseSource(om);
 
@@ -667,9 +690,9 @@ public partial class ImgSource
 
             if (data != System.IntPtr.Zero)
             {
-                // Same 4-byte row padding as the other readers; at 1 bpp, width 20 gives 20 / 8 =
-                // 2 bytes, padded to 4.
-                dib_stride = ((bitsDepth * width) / 8);
+                // Same 4-byte row padding as the other readers; at 1 bpp, width 20 gives
+                // (20 + 7) / 8 = 3 bytes, padded to 4.
+                dib_stride = ((bitsDepth * width + 7) / 8);
                 if ((dib_stride % 4) != 0)
                 {
                      dib_stride += (4 - (dib_stride % 4)); 
@@ -694,8 +717,8 @@ public partial class ImgSource
                 try 
                 {
                     img = new Bitmap((int)width, (int)height, (int)dib_stride, _pixFormat, data);
+                    img.Palette = Utils.RGBQuadToPalette(_palette);
                     bmp2 = new Bitmap((Image)img);
-                    bmp2.Palette = Utils.RGBQuadToPalette(_palette);
                     img.Dispose();
 
                 }
@@ -703,6 +726,7 @@ public partial class ImgSource
                 {
                     bmp2 = null;
                 }
+                Marshal.FreeHGlobal(data);
 
             }
             else
@@ -787,7 +811,7 @@ public partial class ImgSource
             IntPtr data = IntPtr.Zero;
 	        UInt32 dataSize = 0;
 
-            bool b = IS40_ExportPSDResourceBlock( psdDst.hnd, data, ref dataSize, flags);
+            bool b = IS40_ExportPSDResourceBlock( psdDst.hnd, ref data, ref dataSize, flags);
             if (b)
             {   
                 // dataSize reported by the engine sets the length of the returned block; null
@@ -831,7 +855,7 @@ public partial class ImgSource
 	        IntPtr descrPtr = IntPtr.Zero;
 
 	        // On failure the caller's arrays are left unchanged.
-	        bool b = IS40_GetPSDResource(psdMgr.hnd, resID, dataPtr, ref dataSize, descrPtr, ref descrSize, flags);
+	        bool b = IS40_GetPSDResource(psdMgr.hnd, resID, ref dataPtr, ref dataSize, ref descrPtr, ref descrSize, flags);
 	        if (!b)
 	        {
 		        return false;
@@ -851,7 +875,7 @@ public partial class ImgSource
             UInt32 resCount = 0;
 
             IntPtr resIDs = IntPtr.Zero;
-            bool b = IS40_GetPSDResourceList(psdMgr.hnd, resIDs, ref resCount, flags);
+            bool b = IS40_GetPSDResourceList(psdMgr.hnd, ref resIDs, ref resCount, flags);
             if (!b)
             {
                 return null;
@@ -913,8 +937,7 @@ public partial class ImgSource
         // Clear all resources created by AddPNGOutputText()
         public bool ClearPNGOutputText()
         {
-            // This calls ClearPNGInputText, so it runs the same engine call as that method.
-            return ClearPNGInputText();
+            return IS40_ClearPNGOutputText();
         }        
         // Copies all metadata captured when loading image to output metadata, which allows it to be written back
         public void CopyPNGInputMetadataToOutputMetadata()
@@ -941,7 +964,8 @@ public partial class ImgSource
         }
         // Retrieve a key/string pair from the input
         // returned compression flag will be 0 for uncompressed, otherwise the return will contain the compression value that is used to hold both strings
-        public bool GetPNGInputText(UInt32 index, string key, string text, ref UInt32 compression)
+        // key and text receive the strings, up to the capacity the caller gives them
+        public bool GetPNGInputText(UInt32 index, System.Text.StringBuilder key, System.Text.StringBuilder text, ref UInt32 compression)
         {
             return IS40_GetPNGInputText( index, key, text, ref compression);
         }        

@@ -70,10 +70,10 @@ namespace ImgSourceLib
             IS40_PNGGetLastBackground(ref i,ref r,ref g,ref b,ref a);
 
             Color clr= new Color();
-            // A nonzero alpha yields gray with that alpha, and the red, green and blue values are
-            // dropped.
+            // A nonzero gray value comes back in the alpha byte, the byte PNGSetDefBackground
+            // passes as gray, along with the red, green and blue values.
             if (a != 0)
-                clr = Color.FromArgb((Int32)a, Color.Gray);
+                clr = Color.FromArgb((Int32)a, (Int32)r, (Int32)g, (Int32)b);
             else
                 clr = Color.FromArgb((Int32)r, (Int32)g, (Int32)b);
 
@@ -139,8 +139,8 @@ namespace ImgSourceLib
             {
                 UInt32 bytesWidth = 0;
                 // Rows are padded to a 4-byte stride; for example 10 pixels at 24bpp give 30
-                // bytes, padded to 32.
-                bytesWidth = width * (UInt32)bitsPerPixel / 8;
+                // bytes, padded to 32, and 10 pixels at 1bpp give 2 bytes, padded to 4.
+                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));
@@ -185,13 +185,13 @@ namespace ImgSourceLib
                     // This bitmap only wraps the native buffer and does not own it, so it is
                     // copied before the buffer can go away.
                     Bitmap imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
+                    // The file's palette is set before the copy, so that the copy takes an
+                    // indexed image's colours from it.
+                    imageTemp.Palette = Utils.RGBQuadToPalette(palette);
 
                     // Create a new bitmap and its graphics to be returned to the user 
                     // so that the buffer can be released
                     image = new Bitmap(imageTemp);
-                    // Setting a palette on a non-indexed bitmap throws, and the catch then turns
-                    // the whole result into null.
-                    image.Palette = Utils.RGBQuadToPalette(palette);
 
                     imageTemp.Dispose();
                 }
@@ -199,6 +199,7 @@ namespace ImgSourceLib
                 {
                     image = null;
                 }
+                Marshal.FreeHGlobal(buffer);
 
                 CloseSource(srcMgr);
                 return image;
@@ -293,7 +294,7 @@ namespace ImgSourceLib
             if (buffer != IntPtr.Zero)
             {
                 UInt32 bytesWidth = 0;
-                bytesWidth = width * (UInt32)bitsPerPixel / 8;
+                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));
@@ -340,6 +341,7 @@ namespace ImgSourceLib
                 {
                     image = null;
                 }
+                Marshal.FreeHGlobal(buffer);
             }
             else
                 image = null;
@@ -514,17 +516,18 @@ namespace ImgSourceLib
             try
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
+                ColorPalette colorPal = Utils.RGBQuadToPalette(palette);
+                // RGBQuadToPalette returns null only when the helper bitmap exposes no palette, in
+                // which case the image keeps its default palette. It is set before the copy, so
+                // that the copy takes an indexed image's colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
 
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-                ColorPalette colorPal = Utils.RGBQuadToPalette(palette);
-                // RGBQuadToPalette returns null only when the helper bitmap exposes no palette, in
-                // which case the copy keeps its default palette.
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -532,6 +535,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
@@ -664,14 +668,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -679,6 +685,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
             return image;
@@ -728,14 +735,14 @@ namespace ImgSourceLib
             IntPtr TIFFTagPtr = IntPtr.Zero;
             UInt32 dataByteCount = 0;
 
-            Boolean getStatus = IS40_GetTIFFBinaryTag(srcMgr.objManager, frameIdx, (UInt32)tiffTagID, TIFFTagPtr, ref dataByteCount, flags);
+            Boolean getStatus = IS40_GetTIFFBinaryTag(srcMgr.objManager, frameIdx, (UInt32)tiffTagID, ref TIFFTagPtr, ref dataByteCount, flags);
 
             CloseSource(srcMgr);
 
             if (getStatus)
             {
                 varData = new byte[dataByteCount];
-                // The pointer passed to the native call is a local that starts as zero.
+                // The native call set the pointer to the tag's bytes.
                 Marshal.Copy(TIFFTagPtr, varData, 0, (Int32)dataByteCount);
                 return varData;
             }
@@ -811,7 +818,7 @@ namespace ImgSourceLib
             //------------------------------------------
             // Calculate the width in bytes
             //------------------------------------------
-            bytesWidth = bitsPerPixel * width / 8;
+            bytesWidth = (bitsPerPixel * width + 7) / 8;
             if ((bytesWidth % 4) != 0)
                 bytesWidth = bytesWidth + (4 - (bytesWidth % 4));
 
@@ -846,14 +853,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-                
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -861,6 +870,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
@@ -1005,8 +1015,11 @@ namespace ImgSourceLib
             flags = 0;
             if (tiffTW != null)
             {
+                // The writer may still write to the destination while it is destroyed, so the
+                // destination is closed after it.
+                Boolean status = IS40_DestroyTIFFWriter_TW(tiffTW.hnd, flags);
                 CloseDest(tiffTW.Mgr);
-                return IS40_DestroyTIFFWriter_TW(tiffTW.hnd, flags);
+                return status;
             }
             return false;
         }
@@ -1090,7 +1103,7 @@ namespace ImgSourceLib
             //------------------------------------------
             // Calculate the width in bytes
             //------------------------------------------
-            bytesWidth = bitsPerPixel * width / 8;
+            bytesWidth = (bitsPerPixel * width + 7) / 8;
             if ((bytesWidth % 4) != 0)
                 bytesWidth = bytesWidth + (4 - (bytesWidth % 4));
 
@@ -1126,14 +1139,16 @@ namespace ImgSourceLib
             {
                 imageTemp = new Bitmap((Int32)width, (Int32)height, (Int32)bytesWidth, pixelformat, buffer);
 
+                // The palette is set before the copy, so that the copy takes an indexed image's
+                // colours from it.
+                if (colorPal != null)
+                {
+                    imageTemp.Palette = colorPal;
+                }
+
                 // Create a new bitmap and its graphics to be returned to the user 
                 // so that the buffer can be released
                 image = new Bitmap(imageTemp);
-
-                if (colorPal != null)
-                {
-                    image.Palette = colorPal;
-                }
 
                 imageTemp.Dispose();
             }
@@ -1141,6 +1156,7 @@ namespace ImgSourceLib
             {
                 image = null;
             }
+            Marshal.FreeHGlobal(buffer);
 
             CloseSource(srcMgr);
 
