@@ -409,12 +409,14 @@ Public Class Composite_Print_Pro
         ' Does nothing until Register has accepted a key.
         If Not Registered Then Exit Sub
         ImgList = _imglist
+        lblList = New System.Collections.Generic.List(Of String)
 
         Dim I As Integer
         Rotated.Clear()
         For I = 0 To ImgList.Count - 1
-            ' Rotated is indexed in parallel with ImgList.
+            ' Rotated and lblList are indexed in parallel with ImgList; these images have no labels.
             Rotated.Add(False)
+            lblList.Add("")
         Next
 
         ' Item 0 is always a menu item, either the first composite layout or "Full Page Images".
@@ -473,7 +475,7 @@ Public Class Composite_Print_Pro
 
     Public Sub Clear()
         If Not Registered Then Exit Sub
-        ' Clears the images but keeps the current labels and layout selection.
+        ' Clears the images and their labels but keeps the layout selection.
         Init(New System.Collections.Generic.List(Of System.Drawing.Image), False)
     End Sub
     Private Sub GenerateSelectedLayout(ByVal mLayout As LayoutDataStruct)

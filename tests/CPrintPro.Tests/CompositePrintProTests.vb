@@ -144,6 +144,16 @@ Public Class CompositePrintProTests
     End Sub
 
     <Fact>
+    Public Sub LabelsShownAfterAnInitWithoutLabels()
+        Using c = NewControl()
+            c.Init(Queue(), True)
+            c.tlbCheckLBL.PerformClick()
+            Assert.True(c.tlbCheckLBL.Checked)
+            Assert.NotEmpty(CType(Field(c, "imgPages"), List(Of Image)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PrintXmlKeepsTheSettings()
         Try
             Using c = NewControl()
