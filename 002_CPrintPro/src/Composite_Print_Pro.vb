@@ -1631,9 +1631,10 @@ Public Class Composite_Print_Pro
         DrawImage(e.Graphics, prnCurrentPage, e.PageBounds, prnCurrentPage.GetBounds(GraphicsUnit.Pixel))
 
         'Check if is the last page
-        If CurrentPage = imgPages.Count - 1 Then
+        If CurrentPage >= imgPages.Count - 1 Then
             ' The last page is judged against imgPages from the latest preview build. The preview
-            ' and GeneratePrintPages must therefore use the same layout and image list.
+            ' and GeneratePrintPages must therefore use the same layout and image list. With no
+            ' pages (an empty list) the one blank page is the last.
             e.HasMorePages = False
         Else
             e.HasMorePages = True

@@ -144,6 +144,23 @@ Public Class CompositePrintProTests
     End Sub
 
     <Fact>
+    Public Sub PrintingAClearedQueueEnds()
+        Using c = NewControl()
+            c.Init(Queue(), Labels(), True)
+            c.Clear()
+            Dim printed As Integer = 0
+            ' Stops a run that would not end by itself after 5 pages.
+            AddHandler c.docPrint.PrintPage, Sub(s, e)
+                                                 printed += 1
+                                                 If printed = 5 Then e.HasMorePages = False
+                                             End Sub
+            AcceptNextDialog(c.FindForm())
+            c.tlbPrintToPrinter.PerformClick()
+            Assert.Equal(1, printed)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LabelsShownAfterAnInitWithoutLabels()
         Using c = NewControl()
             c.Init(Queue(), True)
