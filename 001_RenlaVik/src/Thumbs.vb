@@ -121,7 +121,7 @@ Public Class Thumbs
         ProgressDone = 0
         Dim i As Integer
         For i = 0 To Files.Count - 1
-            Dim Img As Image
+            Dim Img As Image = Nothing
 
             If (Caching) Then
                 Img = m_ThumbsCaching.LoadThumbImage(Files(i))
@@ -395,6 +395,8 @@ Public Class Thumbs
                     Dim x As Single = (ThumbsW - Img.Width) / 2
                     Dim y As Single = (ThumbsH - Img.Height) / 2
                     dc.DrawImage(Img, x, y)
+                    dc.Dispose()
+                    Img.Dispose()
                     Return bmp
 
                 ElseIf (CreateThumb(File) = True) Then
@@ -431,6 +433,7 @@ Public Class Thumbs
 
                 Dim Gx As Graphics = System.Drawing.Graphics.FromImage(Bmp)
                 Gx.DrawImage(Img, 0, 0, k, j)
+                Gx.Dispose()
                 Dim jgpEncoder As ImageCodecInfo = GetEncoderInfo("jpeg")
                 Dim myEncoderParameters As New EncoderParameters(1)
                 Dim myEncoderParameter As New EncoderParameter(Encoder.Quality, CLng(ThumbsQuality))
