@@ -264,13 +264,15 @@ Public Class ctlTextTool
                     iNewLine += kNewLine.Length
                 End If
                 Dim NextNewLine As Integer = sText.IndexOf(kNewLine, iNewLine + 1)
+                ' ToMeasure becomes the text up to the end of this line, so the heights measured
+                ' below count the lines above it too.
                 If NextNewLine < 0 Then
                     LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine), TextFont)
-                    ToMeasure &= sText.Substring(iNewLine)
+                    ToMeasure = sText
                 Else
                     LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine, _
                                 NextNewLine - iNewLine), TextFont)
-                    ToMeasure &= sText.Substring(iNewLine, NextNewLine - iNewLine)
+                    ToMeasure = sText.Substring(0, NextNewLine)
                 End If
             End If
         End With
@@ -358,16 +360,16 @@ Public Class ctlTextTool
             If NLInd < 0 Then NLInd = ToMeasure.Length
             If NLInd > 0 Then
                 LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure + _
-                        IIf(DoneMeasure <> "", kNewLine, "") + ToMeasure.Substring(0, NLInd), _
+                        IIf(LnsUp > 0, kNewLine, "") + ToMeasure.Substring(0, NLInd), _
                         TextFont))
             Else
-                ' An empty line is measured with its newline so it still takes up one line of
-                ' height.
-                LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure & kNewLine, TextFont))
+                ' An empty line is measured with its newline, or as a space when it is the first
+                ' line, so it takes up one line of height.
+                LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure & IIf(LnsUp > 0, kNewLine, " "), TextFont))
             End If
             ' The newline is added here so the returned index counts the newline characters, the
             ' same way txtText counts them.
-            If DoneMeasure <> "" Then DoneMeasure &= kNewLine
+            If LnsUp > 0 Then DoneMeasure &= kNewLine
             If LnsUp <= pnt.Y And LnsUpTmp >= pnt.Y Then
                 Dim LineToMeasure As String = ToMeasure.Substring(0, NLInd)
                 If TextAlignment = HorizontalAlignment.Left Then
@@ -452,8 +454,11 @@ Public Class ctlTextTool
     End Sub
     Private Sub txtText_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtText.Leave
         If Not Me.Visible Then Exit Sub
-        If LastDrawnSelLength > 0 Then PrintSelection(LastDrawnSelStart, _
-                                LastDrawnSelLength, txtText.CreateGraphics, TextAlignment)
+        If PrevLen > 0 Then
+            Dim gr As Graphics = txtText.CreateGraphics
+            PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
+            gr.Dispose()
+        End If
         ' Clearing these stops the next tick from inverting an old selection that is already
         ' erased.
         PrevSel = 0 : PrevLen = 0

@@ -1,4 +1,5 @@
 Imports System.Drawing.Imaging
+Imports System.Reflection
 Imports RenlaVik
 
 Public Class EditTests
@@ -108,6 +109,16 @@ Public Class EditTests
                 Next
             Next
             Assert.True(dark > 100, dark.ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextToolClickBelowAnEmptyFirstLinePlacesTheCaretOnTheClickedLine()
+        Using t As New ctlTextTool()
+            t.Text = Environment.NewLine & "abc" & Environment.NewLine & "def"
+            Dim y As Integer = CInt(t.TextFont.GetHeight() * 1.5)
+            GetType(ctlTextTool).GetMethod("pnlText_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(t, {Nothing, New MouseEventArgs(MouseButtons.Left, 1, 0, y, 0)})
+            Assert.Equal(Environment.NewLine.Length, t.txtText.SelectionStart)
         End Using
     End Sub
 
