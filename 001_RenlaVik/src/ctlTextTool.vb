@@ -121,7 +121,7 @@ Public Class ctlTextTool
                     If PrevSel <> .SelectionStart Or PrevLen <> .SelectionLength Then
                         PrevSel = .SelectionStart
                         PrevLen = .SelectionLength
-                        If PrevLen = 0 Then Exit Sub
+                        If PrevLen = 0 Then gr.Dispose() : Exit Sub
                         PrevAlign = .TextAlign
                         PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
                     End If
@@ -132,7 +132,7 @@ Public Class ctlTextTool
                 ' The timer ticks every 150 ms, so the caret moves or blinks only on every fifth
                 ' tick, about every 750 ms.
                 trmCursorCycle = (trmCursorCycle + 1) Mod 5
-                If trmCursorCycle <> 0 Then Exit Sub
+                If trmCursorCycle <> 0 Then gr.Dispose() : Exit Sub
                 ' Once the selection is gone, its last highlight is erased by inverting it again.
                 If PrevLen <> 0 Then
                     PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
@@ -190,11 +190,12 @@ Public Class ctlTextTool
                 CursorY = NewLineY
                 FillReversibleRectangle(CursorX, CursorY, 2, CharHeight)
             End If
+            gr.Dispose()
         End With
     End Sub
 
     Private Sub pnlText_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pnlText.Paint
-        Dim gr As Graphics = pnlText.CreateGraphics
+        Dim gr As Graphics = e.Graphics
         gr.TextRenderingHint = TextRenderingHint.AntiAlias
         gr.FillRectangle(Brushes.Transparent, New Rectangle(0, 0, txtText.Width, txtText.Height))
         DrawText(gr, 0, 0)
@@ -228,6 +229,7 @@ Public Class ctlTextTool
         If txtText.SelectionLength > 0 Then
             Dim gr As Graphics = pnlText.CreateGraphics
             PrintSelection(txtText.SelectionStart, txtText.SelectionLength, gr, TextAlignment)
+            gr.Dispose()
         End If
     End Sub
     ''' <summary>
@@ -377,18 +379,22 @@ Public Class ctlTextTool
                     ' pnt.X. If none fits, the start of the line is returned.
                     For I As Integer = LineToMeasure.Length To 0 Step -1
                         If MeasureStringWidth(gr, LineToMeasure.Substring(0, I), TextFont) <= pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length
                 ElseIf TextAlignment = HorizontalAlignment.Center Then
                     Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
                     For I As Integer = LineToMeasure.Length To 0 Step -1
                         If (pnlText.Width - FilmWidth) / 2 + MeasureStringWidth(gr, _
                                 LineToMeasure.Substring(0, I), TextFont) <= pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length
                 Else
                     Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
@@ -397,9 +403,11 @@ Public Class ctlTextTool
                     For I As Integer = 1 To LineToMeasure.Length
                         If pnlText.Width - FilmWidth + MeasureStringWidth(gr, LineToMeasure. _
                                             Substring(0, I), TextFont) > pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I - 1
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length + LineToMeasure.Length
                 End If
             End If
@@ -411,6 +419,7 @@ Public Class ctlTextTool
                 ToMeasure = ""
             End If
         End While
+        gr.Dispose()
         Return -1
     End Function
 

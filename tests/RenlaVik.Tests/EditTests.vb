@@ -113,6 +113,23 @@ Public Class EditTests
     End Sub
 
     <Fact>
+    Public Sub TextToolPanelPaintsItsTextOnTheGivenGraphics()
+        Using t As New ctlTextTool(), b As New Bitmap(t.pnlText.Width, t.pnlText.Height)
+            t.TextFont = New Font(FontFamily.GenericSansSerif, 24, FontStyle.Bold)
+            t.Text = "HH"
+            Graphics.FromImage(b).Clear(Color.White)
+            t.pnlText.DrawToBitmap(b, New Rectangle(0, 0, b.Width, b.Height))
+            Dim dark As Integer = 0
+            For x As Integer = 0 To 79
+                For y As Integer = 0 To 39
+                    If b.GetPixel(x, y).R < 100 Then dark += 1
+                Next
+            Next
+            Assert.True(dark > 100, dark.ToString())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextToolClickBelowAnEmptyFirstLinePlacesTheCaretOnTheClickedLine()
         Using t As New ctlTextTool()
             t.Text = Environment.NewLine & "abc" & Environment.NewLine & "def"
