@@ -121,7 +121,7 @@ Public Class ctlTextTool
                     If PrevSel <> .SelectionStart Or PrevLen <> .SelectionLength Then
                         PrevSel = .SelectionStart
                         PrevLen = .SelectionLength
-                        If PrevLen = 0 Then Exit Sub
+                        If PrevLen = 0 Then gr.Dispose() : Exit Sub
                         PrevAlign = .TextAlign
                         PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
                     End If
@@ -132,7 +132,7 @@ Public Class ctlTextTool
                 ' The timer ticks every 150 ms, so the caret moves or blinks only on every fifth
                 ' tick, about every 750 ms.
                 trmCursorCycle = (trmCursorCycle + 1) Mod 5
-                If trmCursorCycle <> 0 Then Exit Sub
+                If trmCursorCycle <> 0 Then gr.Dispose() : Exit Sub
                 ' Once the selection is gone, its last highlight is erased by inverting it again.
                 If PrevLen <> 0 Then
                     PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
@@ -190,11 +190,12 @@ Public Class ctlTextTool
                 CursorY = NewLineY
                 FillReversibleRectangle(CursorX, CursorY, 2, CharHeight)
             End If
+            gr.Dispose()
         End With
     End Sub
 
     Private Sub pnlText_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pnlText.Paint
-        Dim gr As Graphics = pnlText.CreateGraphics
+        Dim gr As Graphics = e.Graphics
         gr.TextRenderingHint = TextRenderingHint.AntiAlias
         gr.FillRectangle(Brushes.Transparent, New Rectangle(0, 0, txtText.Width, txtText.Height))
         DrawText(gr, 0, 0)
@@ -228,6 +229,7 @@ Public Class ctlTextTool
         If txtText.SelectionLength > 0 Then
             Dim gr As Graphics = pnlText.CreateGraphics
             PrintSelection(txtText.SelectionStart, txtText.SelectionLength, gr, TextAlignment)
+            gr.Dispose()
         End If
     End Sub
     ''' <summary>
@@ -264,13 +266,15 @@ Public Class ctlTextTool
                     iNewLine += kNewLine.Length
                 End If
                 Dim NextNewLine As Integer = sText.IndexOf(kNewLine, iNewLine + 1)
+                ' ToMeasure becomes the text up to the end of this line, so the heights measured
+                ' below count the lines above it too.
                 If NextNewLine < 0 Then
                     LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine), TextFont)
-                    ToMeasure &= sText.Substring(iNewLine)
+                    ToMeasure = sText
                 Else
                     LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine, _
                                 NextNewLine - iNewLine), TextFont)
-                    ToMeasure &= sText.Substring(iNewLine, NextNewLine - iNewLine)
+                    ToMeasure = sText.Substring(0, NextNewLine)
                 End If
             End If
         End With
@@ -358,16 +362,16 @@ Public Class ctlTextTool
             If NLInd < 0 Then NLInd = ToMeasure.Length
             If NLInd > 0 Then
                 LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure + _
-                        IIf(DoneMeasure <> "", kNewLine, "") + ToMeasure.Substring(0, NLInd), _
+                        IIf(LnsUp > 0, kNewLine, "") + ToMeasure.Substring(0, NLInd), _
                         TextFont))
             Else
-                ' An empty line is measured with its newline so it still takes up one line of
-                ' height.
-                LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure & kNewLine, TextFont))
+                ' An empty line is measured with its newline, or as a space when it is the first
+                ' line, so it takes up one line of height.
+                LnsUpTmp = CInt(MeasureStringHeight(gr, DoneMeasure & IIf(LnsUp > 0, kNewLine, " "), TextFont))
             End If
             ' The newline is added here so the returned index counts the newline characters, the
             ' same way txtText counts them.
-            If DoneMeasure <> "" Then DoneMeasure &= kNewLine
+            If LnsUp > 0 Then DoneMeasure &= kNewLine
             If LnsUp <= pnt.Y And LnsUpTmp >= pnt.Y Then
                 Dim LineToMeasure As String = ToMeasure.Substring(0, NLInd)
                 If TextAlignment = HorizontalAlignment.Left Then
@@ -375,18 +379,22 @@ Public Class ctlTextTool
                     ' pnt.X. If none fits, the start of the line is returned.
                     For I As Integer = LineToMeasure.Length To 0 Step -1
                         If MeasureStringWidth(gr, LineToMeasure.Substring(0, I), TextFont) <= pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length
                 ElseIf TextAlignment = HorizontalAlignment.Center Then
                     Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
                     For I As Integer = LineToMeasure.Length To 0 Step -1
                         If (pnlText.Width - FilmWidth) / 2 + MeasureStringWidth(gr, _
                                 LineToMeasure.Substring(0, I), TextFont) <= pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length
                 Else
                     Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
@@ -395,9 +403,11 @@ Public Class ctlTextTool
                     For I As Integer = 1 To LineToMeasure.Length
                         If pnlText.Width - FilmWidth + MeasureStringWidth(gr, LineToMeasure. _
                                             Substring(0, I), TextFont) > pnt.X Then
+                            gr.Dispose()
                             Return DoneMeasure.Length + I - 1
                         End If
                     Next
+                    gr.Dispose()
                     Return DoneMeasure.Length + LineToMeasure.Length
                 End If
             End If
@@ -409,6 +419,7 @@ Public Class ctlTextTool
                 ToMeasure = ""
             End If
         End While
+        gr.Dispose()
         Return -1
     End Function
 
@@ -452,8 +463,11 @@ Public Class ctlTextTool
     End Sub
     Private Sub txtText_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtText.Leave
         If Not Me.Visible Then Exit Sub
-        If LastDrawnSelLength > 0 Then PrintSelection(LastDrawnSelStart, _
-                                LastDrawnSelLength, txtText.CreateGraphics, TextAlignment)
+        If PrevLen > 0 Then
+            Dim gr As Graphics = txtText.CreateGraphics
+            PrintSelection(PrevSel, PrevLen, gr, PrevAlign)
+            gr.Dispose()
+        End If
         ' Clearing these stops the next tick from inverting an old selection that is already
         ' erased.
         PrevSel = 0 : PrevLen = 0
