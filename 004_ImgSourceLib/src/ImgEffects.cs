@@ -657,14 +657,7 @@ namespace ImgSourceLib
         // also called the Exit procedure from the DLLs
         ~ImgEffects()
         {           
-            // The dispose is wrapped in a catch, so a failure there does not stop the Exit call
-            // below.
-            try
-            {
-                if (imgCurrent != null)	
-                    imgCurrent.Dispose();
-            }
-            catch{}	
+            // imgCurrent is not disposed here: the auto effects return it, so the caller owns it.
             // Each instance calls Exit when finalized.
             ISE40_Exit();
         }
@@ -2339,17 +2332,17 @@ namespace ImgSourceLib
 			
             // 0.41666... is 1/2.4, the inverse of the gamma used in rgbtolab.
             if ( r > 0.0031308 ) 
-                r = 1.055 * Math.Pow( r, 0.4166666666666667 )-0.065;
+                r = 1.055 * Math.Pow( r, 0.4166666666666667 )-0.055;
             else                      
                 r = 12.92 * r;
 
             if ( g > 0.0031308 ) 
-                g = 1.055 * Math.Pow( g, 0.4166666666666667 )-0.065;
+                g = 1.055 * Math.Pow( g, 0.4166666666666667 )-0.055;
             else                      
                 g = 12.92 * g;
 
             if ( bb > 0.0031308 ) 
-                bb = 1.055 * Math.Pow( bb, 0.4166666666666667 ) - 0.065;
+                bb = 1.055 * Math.Pow( bb, 0.4166666666666667 ) - 0.055;
             else                      
                 bb = 12.92 * bb;
 
@@ -2600,10 +2593,10 @@ namespace ImgSourceLib
                 // prevY and nextY are clamped to the image, so the first and last rows use their
                 // own value as the missing neighbour and the difference on that side is zero.
                 int nextY = 1>=height ? height-1 : 1;
-                // When nextY reaches the last row, the condition steps it back by one and runs one
+                // When nextY passes the last row, the condition steps it back by one and runs one
                 // more iteration only if that makes it equal to y; this processes the final row
-                // with nextY == y.
-                while(nextY<height-1 || y==(nextY=nextY-1))
+                // with nextY == y. Columns run the same way, and nextX is the column to the right.
+                while(nextY<height || y==(nextY=nextY-1))
                 {
                     s0 = src[3*(prevY*width)+chan];
                     s2 = s3 = src[3*(y*width)+chan];
@@ -2611,11 +2604,11 @@ namespace ImgSourceLib
 
                     int x=0;
                     int nextX = 1>=width ? width-1 : 1;
-                    while(nextX<width-1 || x==(nextX=nextX-1))
+                    while(nextX<width || x==(nextX=nextX-1))
                     {
-                        s1 = src[3*(prevY*width+nextX+1)+chan];
-                        s4 = src[3*(y*width+nextX+1)+chan];
-                        s7 = src[3*(nextY*width+nextX+1)+chan];
+                        s1 = src[3*(prevY*width+nextX)+chan];
+                        s4 = src[3*(y*width+nextX)+chan];
+                        s7 = src[3*(nextY*width+nextX)+chan];
 
                         dxNext=s4-s3;
                         dxPrev=s3-s2;
@@ -2921,12 +2914,12 @@ namespace ImgSourceLib
 
         private void rgbtoint(int[] C, byte[] rgb, int size)
         {
-            // Starts at byte 1 and steps by 4, so byte 0 of every pixel is never read here.
-            int l=1;
+            // Starts at byte 0 and steps by 4, so byte 3 (alpha) of every pixel is never read here.
+            int l=0;
             for(int i=0;i<size;i++) {
-                // Packs bytes 1 to 3 of each 4-byte pixel into one int, in 10-bit fields at bits
-                // 0, 10 and 20. Each field has 2 spare bits above its 8-bit value, so the 1-2-1
-                // blur sum can reach 4*255 = 1020 without spilling into the next field.
+                // Packs bytes 0 to 2 (blue, green, red) of each 4-byte pixel into one int, in 10-bit
+                // fields at bits 0, 10 and 20. Each field has 2 spare bits above its 8-bit value, so
+                // the 1-2-1 blur sum can reach 4*255 = 1020 without spilling into the next field.
                 C[i]=rgb[l]+(rgb[l+1]<<10)+(rgb[l+2]<<20);
                 l+=4;
             }
@@ -2936,12 +2929,12 @@ namespace ImgSourceLib
         {
             int l=0;
             for(int i=0;i<size;i++) {
-                // Skips byte 0 of each pixel so the three fields go back to the same bytes
-                // rgbtoint read them from; byte 0 keeps whatever the copied buffer held.
-                l++;
+                // Skips byte 3 of each pixel so the three fields go back to the same bytes
+                // rgbtoint read them from; byte 3 keeps whatever the copied buffer held.
                 rgb[l++]=(byte)(C[i]&0xFF);
                 rgb[l++]=(byte)((C[i]>>10)&0xFF);
                 rgb[l++]=(byte)((C[i]>>20)&0xFF);
+                l++;
             }
         }
 

@@ -32,6 +32,52 @@ public class ImgEffectsTests
         Assert.Equal(Color.FromArgb(255, 255, 255), res.GetPixel(4, 0));
     }
 
+    [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
+    static Bitmap AutoLevelsOfDroppedEffects(Bitmap img) { return new ImgEffects().AutoLevels(img); }
+
+    [Fact]
+    public void AutoLevels_ResultOutlivesTheEffects()
+    {
+        Bitmap res = null;
+        Bitmap img = ImgSourceTests.Fill(5, 3, (x, y) => x < 2 ? Color.FromArgb(50, 60, 70) : Color.FromArgb(150, 160, 170));
+        System.Threading.Thread t = new System.Threading.Thread(() => res = AutoLevelsOfDroppedEffects(img));
+        t.Start();
+        t.Join();
+        System.GC.Collect();
+        System.GC.WaitForPendingFinalizers();
+        Assert.Equal(Color.FromArgb(255, 255, 255), res.GetPixel(4, 0));
+    }
+
+    [Fact]
+    public void AutoWhiteBalance_KeepsAGreyRamp()
+    {
+        Bitmap res = fx.AutoWhiteBalance(ImgSourceTests.Fill(256, 2, (x, y) => Color.FromArgb(x, x, x)));
+        for (int x = 0; x < 256; x++)
+            Assert.InRange(res.GetPixel(x, 1).G, x - 1, x + 1);
+    }
+
+    [Fact]
+    public void SoftFocus_BlursBlueLikeRed()
+    {
+        Bitmap res = fx.SoftFocus(ImgSourceTests.Fill(8, 3, (x, y) => x % 2 == 0 ? Color.Black : Color.Magenta), 1, 100, 0);
+        for (int x = 0; x < 8; x++)
+            Assert.Equal(res.GetPixel(x, 1).R, res.GetPixel(x, 1).B);
+    }
+
+    [Fact]
+    public void ImageDenoising_KeepsAFramedDiscSymmetric()
+    {
+        // A disc in a frame one pixel wide
+        Bitmap res = (Bitmap)fx.ImageDenoising(ImgSourceTests.Fill(21, 21, (x, y) => (x - 10) * (x - 10) + (y - 10) * (y - 10) <= 25
+            || x % 20 == 0 || y % 20 == 0 ? Color.FromArgb(200, 100, 50) : Color.FromArgb(20, 40, 60)), 20, 0.2f, 0.9f, 0.1f, 1.5f, 0.8f, 30, 2, false);
+        for (int y = 0; y < 21; y++)
+            for (int x = 0; x < 21; x++)
+            {
+                Assert.Equal(res.GetPixel(x, y), res.GetPixel(20 - x, y));
+                Assert.Equal(res.GetPixel(x, y), res.GetPixel(x, 20 - y));
+            }
+    }
+
     [Fact]
     public void ImageDenoising_KeepsUniformColourAndFlatAreasBesideAHardEdge()
     {
