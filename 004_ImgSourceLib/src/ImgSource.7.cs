@@ -27,8 +27,9 @@ namespace ImgSourceLib
 
             ColorPalette bmpPal = Utils.RGBQuadToPalette(pal);
             // GDI+ needs a row stride that is a multiple of 4 bytes, so the packed row length is
-            // rounded up. For example, 10 pixels at 24 bits is 30 bytes, which becomes 32.
-            byteWidth = (tiff.tiffDim.bitDepth * width) / 8;
+            // rounded up. For example, 10 pixels at 24 bits is 30 bytes, which becomes 32, and 10
+            // pixels at 1 bit is 2 bytes, which becomes 4.
+            byteWidth = (tiff.tiffDim.bitDepth * width + 7) / 8;
             if ((byteWidth % 4) != 0)
                 byteWidth = byteWidth + (4 - (byteWidth % 4));
 
@@ -47,18 +48,20 @@ namespace ImgSourceLib
             try
             {
                 bmp = new Bitmap((int)width, (int)height, (int)byteWidth, format, hModBuf);
+                // apply the palette, if any, before the copy takes an indexed image's colours
+                if (bmpPal != null)
+                    bmp.Palette = bmpPal;
                 // The first bitmap only wraps the native buffer and does not own it. Copying it
                 // into a new Bitmap gives the caller pixels that no longer depend on hModBuf, so
-                // the wrapper can be disposed straight away.
+                // the wrapper can be disposed and the buffer freed straight away.
                 cloneBmp = new Bitmap(bmp);
-                // apply the palette, if any
-                if (bmpPal != null)
-                    cloneBmp.Palette = bmpPal;
                 bmp.Dispose();
+                Marshal.FreeHGlobal(hModBuf);
             }
             catch
             {
                 cloneBmp = null;
+                Marshal.FreeHGlobal(hModBuf);
                 // A failed bitmap build is reported as null rather than an exception.
                 return null;
             }
@@ -116,7 +119,7 @@ namespace ImgSourceLib
             Byte[] tagBuf;
 
             IntPtr tag = IntPtr.Zero;
-            bool bResult = IS40_GetTLAInputTag(index, tag, ref tagSize);
+            bool bResult = IS40_GetTLAInputTag(index, ref tag, ref tagSize);
             // A failed lookup returns null rather than an empty array.
             if (!bResult)
                 return null;
@@ -207,16 +210,17 @@ namespace ImgSourceLib
                     // This temporary bitmap shares hModBuf's memory. The copy made on the next
                     // line is what gets returned, so the result never points into native memory.
                     Bitmap button = new Bitmap((int)width, (int)height, (int)byteWidth, format, hModBuf);
-                    bmp = new Bitmap(button);
-                    // apply the palette, if any
+                    // apply the palette, if any, before the copy takes an indexed image's colours
                     if (bmpPal != null)
-                        bmp.Palette = bmpPal;
+                        button.Palette = bmpPal;
+                    bmp = new Bitmap(button);
                     button.Dispose();
                 }
                 catch
                 {
                     bmp = null;
                 }
+                Marshal.FreeHGlobal(hModBuf);
                 CloseSource(objMng);
                 return (Image)bmp;
             }
@@ -256,8 +260,9 @@ namespace ImgSourceLib
                                    flags);
 
             // The stride is padded to a 4-byte boundary for GDI+. For example, 20 pixels at 8 bits
-            // is 20 bytes and stays 20, while 21 pixels becomes 24.
-            byteWidth = (bitsPerPixel * width) / 8;
+            // is 20 bytes and stays 20, while 21 pixels becomes 24, and 33 pixels at 1 bit is 5
+            // bytes, which becomes 8.
+            byteWidth = (bitsPerPixel * width + 7) / 8;
             if ((byteWidth % 4) != 0)
                 byteWidth = byteWidth + (4 - (byteWidth % 4));
             UInt32 bpp = bitsPerPixel;
@@ -272,7 +277,8 @@ namespace ImgSourceLib
             try
             {
                 // This wraps the native buffer without copying it. The bitmap built from it on the
-                // next line holds its own pixels, which is why bmpTmp can be disposed.
+                // next line holds its own pixels, which is why bmpTmp can be disposed and the
+                // buffer freed.
                 bmpTmp = new Bitmap((int)width, (int)height, (int)byteWidth, format, hModBuf);
                 bmp = new Bitmap(bmpTmp);
                 bmpTmp.Dispose();
@@ -281,6 +287,7 @@ namespace ImgSourceLib
             {
                 bmp = null;
             }
+            Marshal.FreeHGlobal(hModBuf);
             CloseSource(objMng);
 
             return (Image)bmp;
@@ -319,6 +326,8 @@ namespace ImgSourceLib
                                             ImageLockMode.ReadWrite, srcImg.PixelFormat);
 
             Bitmap destImg = new Bitmap((int)destWidth, (int)destHeight, srcImg.PixelFormat);
+            // The resized indices refer to the source palette, not to a new bitmap's default one.
+            destImg.Palette = srcImg.Palette;
 
             BitmapData destData = destImg.LockBits(new Rectangle(0, 0, (int)destWidth, (int)destHeight),
                                              ImageLockMode.ReadWrite, destImg.PixelFormat);
@@ -334,9 +343,9 @@ namespace ImgSourceLib
             if ((destStride % 4) != 0)
                 destStride = destStride + (4 - (destStride % 4));
 
-            // Palette returns a copy of the bitmap's palette, so the array pinned here is that
-            // copy. Changes the library makes to it do not reach srcImg.
-            GCHandle palHandle = GCHandle.Alloc(srcImg.Palette.Entries, GCHandleType.Pinned);
+            // The array pinned here is an RGBQUAD copy of the bitmap's palette. Changes the library
+            // makes to it do not reach srcImg.
+            GCHandle palHandle = GCHandle.Alloc(Utils.PaletteToRGBQuad(srcImg.Palette), GCHandleType.Pinned);
             IntPtr pPal = palHandle.AddrOfPinnedObject();
 
             bool bResult = IS40_Resize8Masked(src, (UInt32)srcImg.Width, (UInt32)srcImg.Height, srcStride,
@@ -487,6 +496,8 @@ namespace ImgSourceLib
         {
             UInt32 flags = 0;
             Bitmap destImg = new Bitmap((int)newWidth, (int)newHeight, srcImg.PixelFormat);
+            // The resized indices refer to the source palette, not to a new bitmap's default one.
+            destImg.Palette = srcImg.Palette;
 
             BitmapData destData = destImg.LockBits(new Rectangle(0, 0, (int)newWidth, (int)newHeight),
                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
@@ -499,9 +510,9 @@ namespace ImgSourceLib
             IntPtr src = srcData.Scan0;
             IntPtr dest = destData.Scan0;
 
-            // A pinned copy of the source palette and its entry count are passed together. A
-            // non-indexed image supplies an empty array and a count of 0.
-            GCHandle palHandle = GCHandle.Alloc(srcImg.Palette.Entries, GCHandleType.Pinned);
+            // A pinned RGBQUAD copy of the source palette and its entry count are passed together.
+            // A non-indexed image supplies an empty array and a count of 0.
+            GCHandle palHandle = GCHandle.Alloc(Utils.PaletteToRGBQuad(srcImg.Palette), GCHandleType.Pinned);
             IntPtr pPal = palHandle.AddrOfPinnedObject();
             bool bResult = IS40_ResizeImage8(src, (UInt32)srcImg.Width, (UInt32)srcImg.Height, (UInt32)src_stride,
                             dest, newWidth, newHeight, dest_stride,
@@ -536,7 +547,7 @@ namespace ImgSourceLib
             IntPtr src = srcData.Scan0;
             IntPtr dest = destData.Scan0;
 
-            GCHandle palHandle = GCHandle.Alloc(srcImg.Palette.Entries, GCHandleType.Pinned);
+            GCHandle palHandle = GCHandle.Alloc(Utils.PaletteToRGBQuad(srcImg.Palette), GCHandleType.Pinned);
             IntPtr pPal = palHandle.AddrOfPinnedObject();
 
             bool bResult = IS40_ResizeImage8To24(src, (UInt32)srcImg.Width, (UInt32)srcImg.Height, (UInt32)src_stride,
@@ -714,9 +725,9 @@ namespace ImgSourceLib
                 height = (UInt32)srcImg.Height;
             }
 
-            // The stride is computed for the rotated width, because the result bitmap is built
-            // with the swapped dimensions. For example, a width of 3 at 3 bytes per pixel is 9
-            // bytes, padded to 12.
+            // The stride is computed for the rotated width, because the rotated rows lie that far
+            // apart in the buffer. For example, a width of 3 at 3 bytes per pixel is 9 bytes,
+            // padded to 12.
             stride = (UInt32)(width * Utils.GetImageBytesPP(srcImg));
 
             if ((stride % 4) != 0)
@@ -737,10 +748,20 @@ namespace ImgSourceLib
                                                         (UInt32)srcImg.Height,
                                                         rotate, chnNr, flags);
 
+            // The rotated rows are copied out of the locked buffer into a bitmap GDI+ owns, before
+            // the source is unlocked.
+            Bitmap destImg = new Bitmap((int)width, (int)height, srcImg.PixelFormat);
+            BitmapData destData = destImg.LockBits(new Rectangle(0, 0, (int)width, (int)height),
+                                                     ImageLockMode.WriteOnly, destImg.PixelFormat);
+            byte[] row = new byte[width * bpcn];
+            for (int y = 0; y < height; y++)
+            {
+                Marshal.Copy(new IntPtr(src.ToInt64() + (long)y * stride), row, 0, row.Length);
+                Marshal.Copy(row, 0, new IntPtr(destData.Scan0.ToInt64() + (long)y * destData.Stride), row.Length);
+            }
+            destImg.UnlockBits(destData);
             ((Bitmap)srcImg).UnlockBits(srcData);
 
-            Bitmap destImg = new Bitmap((int)width, (int)height, (int)stride,
-                                           srcImg.PixelFormat, srcData.Scan0);
             if (!bResult)
                 return null;
 

@@ -4055,7 +4055,7 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetTLAInputTag" )]
 		private static extern bool IS40_GetTLAInputTag( 
 			uint  uIndex,  
-			IntPtr phData,  
+			ref IntPtr phData,  
 			ref uint  puDataLen 
 			);
 
