@@ -97,10 +97,13 @@ namespace ImgSourceLib
         public struct ObjManager
         {
             public IntPtr objManager;
+            // A memory destination's buffer, pinned until CloseDest.
+            internal GCHandle outBuf;
 
             public ObjManager(IntPtr _objManager)
             {
                 this.objManager = _objManager;
+                this.outBuf = new GCHandle();
             }
         }
 
@@ -219,7 +222,10 @@ namespace ImgSourceLib
         
         private uint CloseDest(ObjManager DestMgr)
         {
-            return IS40_CloseDest(DestMgr.objManager);
+            uint ret = IS40_CloseDest(DestMgr.objManager);
+            if (DestMgr.outBuf.IsAllocated)
+                DestMgr.outBuf.Free();
+            return ret;
         }
 
         private uint CloseSource(ObjManager SrcMgr)
@@ -285,10 +291,13 @@ namespace ImgSourceLib
 
         private ObjManager OpenMemoryDest(uint bufLen, bool append)
         {
-            // This buffer is local, so the native manager keeps the only reference to it; callers
-            // cannot reach the written bytes through this method.
+            // The native manager writes into this buffer until it is closed, so the buffer stays
+            // pinned in the manager (outBuf.Target) until CloseDest.
             byte[] OutBuf = new byte[bufLen];
-            return new ObjManager(IS40_OpenMemoryDest(OutBuf, bufLen, append));
+            GCHandle h = GCHandle.Alloc(OutBuf, GCHandleType.Pinned);
+            ObjManager mgr = new ObjManager(IS40_OpenMemoryDest(h.AddrOfPinnedObject(), bufLen, append));
+            mgr.outBuf = h;
+            return mgr;
         }
 
         private ObjManager OpenNullDest(uint flags)
@@ -498,6 +507,8 @@ namespace ImgSourceLib
                     // must stay allocated for as long as the image lives. DeleteImage is the
                     // matching release.
                     Bitmap tempBmp = new Bitmap((int)W, (int)H, (int)stride, format, hDst);
+                    // An 8-bit read is grayscale, so it gets a gray palette in place of the default.
+                    if (format == PixelFormat.Format8bppIndexed) Utils.SetGrayPalette(tempBmp);
                     byte[] RGBASwapMatrix = null;
                     if (format == PixelFormat.Format24bppRgb ||
                         format == PixelFormat.Format48bppRgb)
@@ -773,6 +784,8 @@ namespace ImgSourceLib
                 try
                 {
                     Bitmap tempBmp = new Bitmap((int)Width, (int)Height, (int)stride, format, hDst);
+                    // An 8-bit read is grayscale, so it gets a gray palette in place of the default.
+                    if (format == PixelFormat.Format8bppIndexed) Utils.SetGrayPalette(tempBmp);
                     // This copy is overwritten a few lines later and is never returned or
                     // disposed.
                     tempImg = new Bitmap(tempBmp);

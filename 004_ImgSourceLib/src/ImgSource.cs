@@ -4529,11 +4529,12 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// The same pinning rule as OpenMemorySource applies to this output buffer.
+		/// The output buffer is written until the destination is closed, so it must stay fixed
+		/// until then.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_OpenMemoryDest" )]
 		private static extern IntPtr IS40_OpenMemoryDest( 
-			[MarshalAs( UnmanagedType.LPArray ) ] byte[]  pOutBuf, 
+			IntPtr  pOutBuf, 
 			uint uBufLen, 
 			bool IsAppend 
 			);
