@@ -133,11 +133,12 @@ namespace ImgSourceLib
 
         /// <summary>
         /// Frees the pin and unlocks the source before checking the result, so cleanup happens on
-        /// both success and failure. The returned Bitmap is built over hDst, which points into the
-        /// managed buffer whose pin was just released.
+        /// both success and failure. The returned Bitmap is a new one that GDI+ owns, with the
+        /// output buffer copied into it.
         /// </summary>
         private Image PostprocessImage(bool res, ProcessData processData)
         {
+            byte[] dstData = (byte[])processData.gcHandle.Target;
             processData.gcHandle.Free();
             ((Bitmap)processData.img).UnlockBits(processData.bData);
             if (!res)
@@ -147,9 +148,15 @@ namespace ImgSourceLib
             Bitmap dstImg = null;
             try
             {
-                // The stride passed here is outStride, the padded packed width, not the source's
-                // locked stride.
-                dstImg = new Bitmap(processData.img.Width, processData.img.Height, (int)processData.outStride, processData.img.PixelFormat, processData.hDst);
+                // The buffer's rows are outStride apart, the padded packed width; each is copied to
+                // the new bitmap's own stride. Indexed images keep the source's palette.
+                dstImg = new Bitmap(processData.img.Width, processData.img.Height, processData.img.PixelFormat);
+                if ((dstImg.PixelFormat & PixelFormat.Indexed) != 0)
+                    dstImg.Palette = processData.img.Palette;
+                BitmapData dData = dstImg.LockBits(new Rectangle(0, 0, dstImg.Width, dstImg.Height), ImageLockMode.WriteOnly, dstImg.PixelFormat);
+                for (int y = 0; y < dstImg.Height; y++)
+                    Marshal.Copy(dstData, y * (int)processData.outStride, new IntPtr(dData.Scan0.ToInt64() + (long)y * dData.Stride), (int)processData.outStride);
+                dstImg.UnlockBits(dData);
             }
             catch
             {
@@ -211,6 +218,25 @@ namespace ImgSourceLib
         }
 
         /// <summary>
+        /// Copies a native pixel buffer, its rows stride bytes apart, into a new Bitmap that GDI+
+        /// owns, at that bitmap's own stride, and frees the buffer.
+        /// </summary>
+        private static Bitmap CopyToBitmap(IntPtr buffer, uint width, uint height, uint stride, PixelFormat format)
+        {
+            Bitmap bmp = new Bitmap((int)width, (int)height, format);
+            BitmapData bData = bmp.LockBits(new Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.WriteOnly, format);
+            byte[] row = new byte[stride];
+            for (int y = 0; y < height; y++)
+            {
+                Marshal.Copy(new IntPtr(buffer.ToInt64() + (long)y * stride), row, 0, (int)stride);
+                Marshal.Copy(row, 0, new IntPtr(bData.Scan0.ToInt64() + (long)y * bData.Stride), (int)stride);
+            }
+            bmp.UnlockBits(bData);
+            Marshal.FreeHGlobal(buffer);
+            return bmp;
+        }
+
+        /// <summary>
         /// Gets bitmap header information from a BMP file.
         /// </summary>
         /// <param name="fileName">BMP header will be read from this file.</param>
@@ -223,8 +249,9 @@ namespace ImgSourceLib
             uint uFlags = 0;
 
             BMPDIM res = new BMPDIM();
+            res.DPIStruct = new IS4DPIStruct();
             uint palNrOfColors = 0;
-            IS40_GetBMPDims(source.objManager, ref res.width, ref res.height, ref res.bitsPerPix, ref res.DPIStruct, uFlags);
+            IS40_GetBMPDims(source.objManager, ref res.width, ref res.height, ref res.bitsPerPix, res.DPIStruct, uFlags);
 
             // Room for 256 entries, the largest palette a BMP of up to 8 bits per pixel can carry;
             // pal stays null when the file has no palette.
@@ -277,8 +304,10 @@ namespace ImgSourceLib
         public System.Drawing.Image ReadBMP(String fileName, uint bitsPerPixel, uint flags)
         {
             System.Drawing.Image res = null;
-            System.Drawing.Bitmap bmp = null;
             System.Drawing.Bitmap bmp2 = null; ;
+            // Zero reads the file's own depth, which the format below has to know.
+            if (bitsPerPixel == 0)
+                bitsPerPixel = GetBMPDims(fileName).bitsPerPix;
             ObjManager source = OpenFileSource(fileName);
             Seek(source, 0, OriginType.AbsolutePosition);
 
@@ -288,9 +317,8 @@ namespace ImgSourceLib
             GCHandle gcHandle = GCHandle.Alloc(pal, GCHandleType.Pinned);
             IntPtr hProc = gcHandle.AddrOfPinnedObject();
             IntPtr dataPointer = IS40_ReadBMP(source.objManager, ref width, ref height, bitsPerPixel, hProc, flags);
-            // Bytes per row from the requested bit depth and the stride that Utils.GetStride gives
-            // for this width.
-            uint rowWidth = (bitsPerPixel * Utils.GetStride(width)) / 8;
+            // Bytes per row: the packed row of the bit depth, padded to a multiple of 4.
+            uint rowWidth = Utils.GetStride((bitsPerPixel * width + 7) / 8);
             PixelFormat pf;
             // Bit depths other than 1, 8, 24 and 32 fall back to 24-bit RGB.
             switch (bitsPerPixel)
@@ -314,14 +342,8 @@ namespace ImgSourceLib
 
             try
             {
-                // This Bitmap only wraps the native pixel buffer. The bits are then wrapped by
-                // bmp2 over the same Scan0 and bmp is disposed, so bmp2 depends on that buffer
-                // staying valid.
-                bmp = new Bitmap((int)width, (int)height, (int)rowWidth, pf, dataPointer);
-                BitmapData bData = bmp.LockBits(new Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat);
-                bmp2 = new Bitmap(bmp.Width, bmp.Height, bData.Stride, bmp.PixelFormat, bData.Scan0);
-                bmp.UnlockBits(bData);
-                bmp.Dispose();
+                // The native pixel buffer is copied into a bitmap that GDI+ owns, and freed.
+                bmp2 = CopyToBitmap(dataPointer, width, height, rowWidth, pf);
 
                 // Indexed images get the palette read from the file; colour images instead have
                 // their channels swapped in place.
@@ -605,13 +627,13 @@ namespace ImgSourceLib
         }
 
         /// <summary>
-        /// The destination is locked as Format32bppRgb while it was created as Format32bppArgb. The
-        /// row size of 4 bytes per pixel is the same in both, so dstStride is packed width times 4.
+        /// The destination is locked in its own Format32bppArgb, so the alpha written is kept. Rows
+        /// of 4 bytes per pixel need no padding, so dstStride is packed width times 4.
         /// </summary>
         public System.Drawing.Image RGBToRGBA(System.Drawing.Image srcImg, uint fillAlpha)
         {
             Bitmap dstImg = new Bitmap(srcImg.Width, srcImg.Height, PixelFormat.Format32bppArgb);
-            BitmapData bData = dstImg.LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppRgb);
+            BitmapData bData = dstImg.LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb);
 
             InplaceProcessData inplaceProcessData;
             InplacePreprocessImage(srcImg, out inplaceProcessData);
@@ -626,14 +648,14 @@ namespace ImgSourceLib
         }
 
         /// <summary>
-        /// Each channel becomes one row of the result array with Width*Height bytes. dstStride is
-        /// the width rounded up to 4, so for widths not divisible by 4 the native stride is larger
-        /// than a row in the array.
+        /// Each channel becomes one row of the result array, Height rows of dstStride bytes each.
+        /// dstStride is the width rounded up to 4, so for widths not divisible by 4 each plane row
+        /// ends in padding.
         /// </summary>
         private byte[,] SplitImage(System.Drawing.Image srcImg, uint flags)
         {
             uint nrOfChannels = (uint)Utils.GetImageBytesPP(srcImg);
-            byte[,] dstImg = new byte[nrOfChannels, srcImg.Height * srcImg.Width];
+            byte[,] dstImg = new byte[nrOfChannels, srcImg.Height * Utils.GetStride((uint)srcImg.Width)];
             uint dstStride = (uint)srcImg.Width;
             if (dstStride % 4 != 0)
                 dstStride = dstStride + (4 - dstStride % 4);

@@ -81,7 +81,7 @@ namespace ImgSourceLib
             ref uint puWidth,
             ref uint puHeight,
             ref uint puBitDepth,
-            ref IS4DPIStruct pDPIStruct,
+            [In, Out] IS4DPIStruct pDPIStruct,
             uint uFlags
             );
 
