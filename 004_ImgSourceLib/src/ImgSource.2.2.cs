@@ -18,16 +18,16 @@ namespace ImgSourceLib
         /// </summary>
         public bool DrawImage(Graphics gr, Image srcImg, int xPos, int yPos, Color[] pal)
         {
+            // Only the width, height and palette of this clone are read. The pixels are read from
+            // srcData. It is made before the source is locked, since a locked bitmap can't be cloned.
+            Image tmp = (Image)srcImg.Clone();
+
             // The source is locked before the switch and stays locked until every branch has
             // drawn.
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                            ImageLockMode.ReadWrite, srcImg.PixelFormat);
             uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
             bool bRet;
-            
-            // Only the width, height and palette of this clone are read. The pixels are read from
-            // srcData.
-            Image tmp = (Image)srcImg.Clone();
 
             switch (bitsPP)
             {
@@ -60,6 +60,11 @@ namespace ImgSourceLib
                     break;
             }
             ((Bitmap)srcImg).UnlockBits(srcData);
+            tmp.Dispose();
+
+            // ReleaseHdc must run before gr is used again for GDI+ drawing, or later calls on gr
+            // fail.
+            gr.ReleaseHdc();
             return bRet;
         }
 
@@ -109,14 +114,14 @@ namespace ImgSourceLib
 
         public bool DrawBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint outWidth, uint outHeight, Color[] pal)
         {
-            // The bitmap is locked for the whole native draw, and Scan0 is passed as the image
-            // pointer.
-            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
-                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+            // The native draw takes a GDI bitmap handle; one is made from Bmp and deleted after
+            // the draw.
+            IntPtr hBmp = Bmp.GetHbitmap();
 
-            bool ret = IS40_DrawHBITMAP(gr.GetHdc(), BmpData.Scan0, xPos, yPos, outWidth, outHeight, pal);
+            bool ret = IS40_DrawHBITMAP(gr.GetHdc(), hBmp, xPos, yPos, outWidth, outHeight, pal);
+            gr.ReleaseHdc();
 
-            Bmp.UnlockBits(BmpData);
+            DeleteObject(hBmp);
 
             return ret;
         }
@@ -125,14 +130,14 @@ namespace ImgSourceLib
         {
             // srcXStart and srcYStart select the top-left corner of the cropped area in source
             // pixels.
-            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
-                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+            IntPtr hBmp = Bmp.GetHbitmap();
 
-            bool ret = IS40_DrawHBITMAPCropped(gr.GetHdc(), BmpData.Scan0, xPos, yPos, 
+            bool ret = IS40_DrawHBITMAPCropped(gr.GetHdc(), hBmp, xPos, yPos, 
                                                srcXStart, srcYStart, outWidth, outHeight, 
                                                pal);
+            gr.ReleaseHdc();
 
-            Bmp.UnlockBits(BmpData);
+            DeleteObject(hBmp);
 
             return ret;
         }
@@ -169,33 +174,39 @@ namespace ImgSourceLib
 
         public bool DrawTransparentBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, Color clrTransparent)
         {
-            BitmapData BmpData = Bmp.LockBits(new Rectangle(0, 0, Bmp.Width, Bmp.Height), 
-                                              ImageLockMode.ReadWrite, Bmp.PixelFormat);
+            IntPtr hBmp = Bmp.GetHbitmap();
             // The transparent colour is passed as a packed ARGB value.
-            bool ret = IS40_DrawTransparentBitmap(gr.GetHdc(), BmpData.Scan0, xPos, yPos, (uint)clrTransparent.ToArgb());
-            Bmp.UnlockBits(BmpData);
+            bool ret = IS40_DrawTransparentBitmap(gr.GetHdc(), hBmp, xPos, yPos, (uint)clrTransparent.ToArgb());
+            gr.ReleaseHdc();
+            DeleteObject(hBmp);
             return ret;
         }
 
         public bool DrawTransparentImage(Graphics gr, Image srcImg, int xPos, int yPos, Color clrTransparent)
         {
-            BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
-                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
+            // The RGB routine reads 3 bytes a pixel, so other formats are drawn from a 24 bit copy.
+            Bitmap rgbImg = (Bitmap)Utils.BitmapTo24Bits(srcImg);
+            BitmapData srcData = rgbImg.LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
+                                                           ImageLockMode.ReadWrite, rgbImg.PixelFormat);
             // The source stride is passed, so padded rows are read correctly.
             bool ret = IS40_DrawTransparentRGB(gr.GetHdc(), srcData.Scan0, (uint)srcImg.Width, (uint)srcImg.Height, (uint)srcData.Stride, xPos, yPos, (uint)clrTransparent.ToArgb());
-            ((Bitmap)srcImg).UnlockBits(srcData);
+            gr.ReleaseHdc();
+            rgbImg.UnlockBits(srcData);
+            if (rgbImg != srcImg)
+                rgbImg.Dispose();
             return ret;
         }
 
         public bool StretchDraw(Graphics gr, Image srcImg, int xPos, int yPos, uint outWidth, uint outHeight)
         {
+            // Cloned before the source is locked, since a locked bitmap can't be cloned.
+            Image tmp = (Image)srcImg.Clone();
+
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                            ImageLockMode.ReadWrite, srcImg.PixelFormat);
             // Depths other than 1 and 8 are drawn with the RGB routine, including 32bpp.
             uint bitsPP = (uint)Utils.GetImageBitsPP(srcImg);
             bool bRet;
-
-            Image tmp = (Image)srcImg.Clone();
 
             switch (bitsPP)
             {
@@ -215,12 +226,20 @@ namespace ImgSourceLib
                                             xPos, yPos, outWidth, outHeight);
                     break;
                 default:
-                    bRet = IS40_StretchDrawRGB(gr.GetHdc(), srcData.Scan0,
-                                            (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
+                    // The RGB routine reads 3 bytes a pixel, so other depths are drawn from a 24 bit
+                    // copy of the clone.
+                    Bitmap rgbImg = (Bitmap)Utils.ConvertTo24Bits(tmp);
+                    BitmapData rgbData = rgbImg.LockBits(new Rectangle(0, 0, rgbImg.Width, rgbImg.Height),
+                                                         ImageLockMode.ReadOnly, rgbImg.PixelFormat);
+                    bRet = IS40_StretchDrawRGB(gr.GetHdc(), rgbData.Scan0,
+                                            (uint)tmp.Width, (uint)tmp.Height, (uint)rgbData.Stride,
                                              xPos, yPos, outWidth, outHeight);
+                    rgbImg.UnlockBits(rgbData);
+                    rgbImg.Dispose();
                     break;
             }
             ((Bitmap)srcImg).UnlockBits(srcData);
+            tmp.Dispose();
 
             // ReleaseHdc must run before gr is used again for GDI+ drawing, or later calls on gr
             // fail.

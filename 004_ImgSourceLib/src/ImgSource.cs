@@ -17,6 +17,12 @@ namespace ImgSourceLib
         private static extern IntPtr GlobalFree( IntPtr hMem );
 
         /// <summary>
+        /// Deletes a GDI object, such as the bitmap handle Bitmap.GetHbitmap makes.
+        /// </summary>
+        [DllImport( "gdi32.dll", EntryPoint="DeleteObject", ExactSpelling=true )]
+        private static extern bool DeleteObject( IntPtr hObject );
+
+        /// <summary>
         /// Every declaration against _ISource40.dll names its export explicitly, with the leading
         /// underscore. Renaming the managed method is therefore harmless, but the EntryPoint text
         /// must match the export exactly. No CallingConvention is given, so the default Winapi
