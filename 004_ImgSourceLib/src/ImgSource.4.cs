@@ -336,6 +336,7 @@ public partial class ImgSource
 		{
 			uint flags = 0;
 			IPTCReader reader = IPTCInitialize(fileName, frameIdx);
+			if ( reader == null ) return null;
 			IPTCWriter writer = IPTCWriteInit();
 			bool bRet = IS40_IPTCCopyTagsFromInputToOutput(writer.objWriter, reader.objReader, flags);
 			IPTCRelease(reader);
@@ -348,9 +349,8 @@ public partial class ImgSource
 		{
 			IntPtr pBuff = IntPtr.Zero;
 			uint size = 0;
-			// pBuff is passed by value as zero, so it is still zero afterwards. The copy below
-			// relies on the native call having supplied the data.
-			bool bRet = IS40_IPTCExport(writer.objWriter, pBuff, ref size, flags);
+			// The native call sets pBuff to the exported data, which the copy below reads.
+			bool bRet = IS40_IPTCExport(writer.objWriter, ref pBuff, ref size, flags);
 
 			if (bRet)
 			{
@@ -365,7 +365,7 @@ public partial class ImgSource
 		{
 			uint sz = 0;
 			IntPtr pBuff = IntPtr.Zero;
-			bool bRet = IS40_IPTCGetTag(reader.objReader, section, tagID, index, pBuff, ref sz);
+			bool bRet = IS40_IPTCGetTag(reader.objReader, section, tagID, index, ref pBuff, ref sz);
 			if (!bRet)
 				return null;
 			byte[] bffr = new byte[sz];
@@ -377,7 +377,7 @@ public partial class ImgSource
 		{
 			IntPtr pBuff = IntPtr.Zero;
 			uint size = 0;
-			bool bRet = IS40_IPTCGetTagList(reader.objReader, pBuff, ref size, flags);
+			bool bRet = IS40_IPTCGetTagList(reader.objReader, ref pBuff, ref size, flags);
 			if (!bRet)
 				return null;
 			byte[] bffr = new byte[size];
@@ -511,7 +511,7 @@ public partial class ImgSource
 			IntPtr buffer = IntPtr.Zero;
 			uint size = 0;
 			uint type = 0;
-			bool bRet = IS40_GetJPGInputMarker(index, buffer, ref size, ref type);
+			bool bRet = IS40_GetJPGInputMarker(index, ref buffer, ref size, ref type);
 			if (!bRet)
 				return null;
 			byte[] data = new byte[size];
@@ -571,7 +571,7 @@ public partial class ImgSource
 			IntPtr buffer = IntPtr.Zero;
 			uint size = 0;
 			uint type = 0;
-			bool bRet = IS40_GetJPGOutputMarker(index, buffer, ref size, ref type);
+			bool bRet = IS40_GetJPGOutputMarker(index, ref buffer, ref size, ref type);
 			if (!bRet)
 				return null;
 			byte[] data = new byte[size];
@@ -660,7 +660,8 @@ public partial class ImgSource
 
 				try
 				{
-					img = new Bitmap((int)width, (int)height, (int)stride, pFormat, pBuffer);
+					// The native rows are copied into a bitmap that GDI+ owns, and the buffer is freed.
+					img = CopyToBitmap(pBuffer, width, height, stride, pFormat);
 					//for 24 or 32 bit jpg images need to flip channel order
 					chanMap = null;
 					if ( img.PixelFormat == PixelFormat.Format24bppRgb)
@@ -675,6 +676,14 @@ public partial class ImgSource
 						chanMap = new byte[4];
 						chanMap [0] = 2; chanMap[1] = 1; chanMap[2] = 0; chanMap[3] = 3;
 						ReorderChannels( img as Image, chanMap);
+					}
+					else
+					{
+						// 8 bit JPEG data is grayscale, so each index gets its own gray level.
+						ColorPalette grays = img.Palette;
+						for (int i = 0; i < 256; i++)
+							grays.Entries[i] = Color.FromArgb(i, i, i);
+						img.Palette = grays;
 					}
 					pImg = img;
 				}
@@ -798,7 +807,7 @@ public partial class ImgSource
 	
 				try
 				{
-					pImg = new Bitmap((int)width, (int)height, (int)stride, PixelFormat.Format24bppRgb, (IntPtr)pBuff);
+					pImg = CopyToBitmap(pBuff, width, height, stride, PixelFormat.Format24bppRgb);
 				}
 				catch
 				{
@@ -829,7 +838,7 @@ public partial class ImgSource
 
 				try
 				{
-					pImg = new Bitmap((int)width, (int)height, (int)stride, PixelFormat.Format24bppRgb, (IntPtr)pBuff);
+					pImg = CopyToBitmap(pBuff, width, height, stride, PixelFormat.Format24bppRgb);
 				}
 				catch
 				{

@@ -78,8 +78,8 @@ namespace ImgSourceLib
 
         /// <summary>
         /// The dimensions come back through ref parameters, so the caller's variables are
-        /// overwritten only by the native side. The DPI struct is passed by reference and must be a
-        /// layout-compatible value type.
+        /// overwritten only by the native side. The DPI struct is a class with sequential layout, so
+        /// the native side gets a pointer to the caller's object and fills it in.
         /// </summary>
         [DllImport("_ISource40.dll", EntryPoint="_IS40_GetBMPDims")]
         private static extern bool IS40_GetBMPDims(
@@ -2408,7 +2408,7 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_IPTCExport" )]
 		private static extern bool IS40_IPTCExport( 
 			IntPtr  hIPTC,  
-			IntPtr  hOut, 
+			ref IntPtr  hOut, 
 			ref uint  uSize,  
 			uint    uFlags
 			);
@@ -2419,14 +2419,14 @@ namespace ImgSourceLib
 			uint uSection, 
 			uint uTagID, 
 			uint uIndex, 
-			IntPtr  phData,  
+			ref IntPtr  phData,  
 			ref uint  puLen 
 			);
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_IPTCGetTagList" )]
 		private static extern bool IS40_IPTCGetTagList( 
 			IntPtr   hIPTC,  
-			IntPtr   phString,  
+			ref IntPtr   phString,  
 			ref uint puLen,  
 			uint     uFlags 
 			);
@@ -2548,7 +2548,7 @@ namespace ImgSourceLib
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetJPGInputMarker" )]
 		private static extern bool IS40_GetJPGInputMarker( 
 			uint uIndex, 
-			IntPtr  phData,  
+			ref IntPtr  phData,  
 			ref uint  puDataLen,  
 			ref uint  puDataType 
 			);
@@ -2584,7 +2584,7 @@ namespace ImgSourceLib
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetJPGOutputMarker" )]
 		private static extern bool IS40_GetJPGOutputMarker(uint uIndex,
-			IntPtr  phData,
+			ref IntPtr  phData,
 			ref uint  puDataLen,
 			ref uint puDataType
 			);
