@@ -16,7 +16,7 @@ namespace ImgSourceLib
         /// The drawing routine is chosen by the source bit depth. Depths other than 1, 8 and 24 use
         /// the RGBA path.
         /// </summary>
-        public bool DrawImage(Graphics gr, Image srcImg, int xPos, int yPos, Color[] pal)
+        public bool DrawImage(Graphics gr, Image srcImg, int xPos, int yPos, IntPtr pal)
         {
             // Only the width, height and palette of this clone are read. The pixels are read from
             // srcData. It is made before the source is locked, since a locked bitmap can't be cloned.
@@ -32,16 +32,16 @@ namespace ImgSourceLib
             switch (bitsPP)
             {
                 case 1:
-                    // For indexed images the image's own palette and the caller's pal are both
-                    // passed.
+                    // For indexed images the image's own palette, as RGBQUADs, and the caller's
+                    // palette handle pal are both passed.
                     bRet = IS40_Draw1Bit(gr.GetHdc(), srcData.Scan0,
                                          (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
-                                         tmp.Palette.Entries, xPos, yPos, pal);
+                                         Utils.PaletteToRGBQuad(tmp.Palette), xPos, yPos, pal);
                     break;
                 case 8:
                     bRet = IS40_Draw8Bit(gr.GetHdc(), srcData.Scan0,
                                          (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
-                                         tmp.Palette.Entries, xPos, yPos, pal);
+                                         Utils.PaletteToRGBQuad(tmp.Palette), xPos, yPos, pal);
                     break;
                 case 24:
                     bRet = IS40_DrawRGB(gr.GetHdc(), srcData.Scan0,
@@ -112,7 +112,7 @@ namespace ImgSourceLib
             else return null;
         }
 
-        public bool DrawBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint outWidth, uint outHeight, Color[] pal)
+        public bool DrawBitmap(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint outWidth, uint outHeight, IntPtr pal)
         {
             // The native draw takes a GDI bitmap handle; one is made from Bmp and deleted after
             // the draw.
@@ -126,7 +126,7 @@ namespace ImgSourceLib
             return ret;
         }
 
-        public bool DrawBitmapCropped(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint srcXStart, uint srcYStart, uint outWidth, uint outHeight, Color[] pal)
+        public bool DrawBitmapCropped(Graphics gr, Bitmap Bmp, int xPos, int yPos, uint srcXStart, uint srcYStart, uint outWidth, uint outHeight, IntPtr pal)
         {
             // srcXStart and srcYStart select the top-left corner of the cropped area in source
             // pixels.
@@ -213,12 +213,12 @@ namespace ImgSourceLib
                 case 1:
                     bRet = IS40_StretchDraw1Bit(gr.GetHdc(), srcData.Scan0,
                                              (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
-                                             tmp.Palette.Entries, xPos, yPos, outWidth, outHeight);
+                                             Utils.PaletteToRGBQuad(tmp.Palette), xPos, yPos, outWidth, outHeight);
                     break;
                 case 8:
                     bRet = IS40_StretchDraw8Bit(gr.GetHdc(), srcData.Scan0,
                                              (uint)tmp.Width, (uint)tmp.Height, (uint)srcData.Stride,
-                                             tmp.Palette.Entries, xPos, yPos, outWidth, outHeight);
+                                             Utils.PaletteToRGBQuad(tmp.Palette), xPos, yPos, outWidth, outHeight);
                     break;
                 case 24:
                     bRet = IS40_StretchDrawRGB(gr.GetHdc(), srcData.Scan0,

@@ -426,7 +426,7 @@ namespace ImgSourceLib
             RGBQuad[] quad = Utils.PaletteToRGBQuad(img.Palette);
             GCHandle gcHandle = GCHandle.Alloc(quad, GCHandleType.Pinned);
             IntPtr hDest = gcHandle.AddrOfPinnedObject();
-            uint nrOfBytesWritten = IS40_WriteBMP(dest.objManager, hSrc, (uint)orgImg.Width, orgImg.Height, (uint)Utils.GetImageBitsPP(orgImg), (uint)bData.Stride, (uint)img.Palette.Entries.GetLength(0), hDest, ref DPIStruct, flags);
+            uint nrOfBytesWritten = IS40_WriteBMP(dest.objManager, hSrc, (uint)orgImg.Width, orgImg.Height, (uint)Utils.GetImageBitsPP(orgImg), (uint)bData.Stride, (uint)img.Palette.Entries.GetLength(0), hDest, DPIStruct, flags);
             
             // The destination is closed while the bits are still locked and the palette still
             // pinned, so both stay valid for the whole native write.

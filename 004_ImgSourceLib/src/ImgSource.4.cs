@@ -268,7 +268,7 @@ public partial class ImgSource
 			ObjManager objMan;
 			ICCProfile iccProfile = new ICCProfile();
 			objMan = OpenFileSource (fileName);
-			bool bRet = IS40_GetICCProfile(objMan.objManager, TiffFrameIdx, iccProfile.handle, ref iccProfile.ICCLenght, flags);
+			bool bRet = IS40_GetICCProfile(objMan.objManager, TiffFrameIdx, ref iccProfile.handle, ref iccProfile.ICCLenght, flags);
 			CloseSource( objMan );
 			if (bRet)
 				return iccProfile;
@@ -500,7 +500,8 @@ public partial class ImgSource
 			JPGDIM jpg = new JPGDIM();
 			uint type = 0;
 			objMan = OpenFileSource (fileName);
-			IS40_GetJPGDims(objMan.objManager, ref jpg.width, ref jpg.height, ref jpg.bitDepth, ref type, ref jpg.flags, ref jpg.DPIStruct, flags);
+			jpg.DPIStruct = new IS4DPIStruct();
+			IS40_GetJPGDims(objMan.objManager, ref jpg.width, ref jpg.height, ref jpg.bitDepth, ref type, ref jpg.flags, jpg.DPIStruct, flags);
 			CloseSource( objMan );
 			jpg.colorSpace = (ColorSpaceType)type;
 			return jpg;
@@ -530,10 +531,12 @@ public partial class ImgSource
 		/// <summary>
 		/// Returns 0 on failure, which cannot be told apart from a marker of size 0.
 		/// </summary>
-		public uint GetJPGInputMarkerInfo(uint index, JPGMarkerType dataType)
+		public uint GetJPGInputMarkerInfo(uint index, ref JPGMarkerType dataType)
 		{
 			uint size = 0;
-			bool bRet = IS40_GetJPGInputMarkerInfo(index, ref size, (uint)dataType);
+			uint type = 0;
+			bool bRet = IS40_GetJPGInputMarkerInfo(index, ref size, ref type);
+			dataType = (JPGMarkerType)type;
 
 			if (!bRet)
 				return 0;
@@ -680,10 +683,7 @@ public partial class ImgSource
 					else
 					{
 						// 8 bit JPEG data is grayscale, so each index gets its own gray level.
-						ColorPalette grays = img.Palette;
-						for (int i = 0; i < 256; i++)
-							grays.Entries[i] = Color.FromArgb(i, i, i);
-						img.Palette = grays;
+						Utils.SetGrayPalette(img);
 					}
 					pImg = img;
 				}

@@ -69,7 +69,7 @@ public partial class ImgSource
 			bool b1;
 			// The bottom palette is passed with its entry count, while the top palette is passed
 			// without one.
-			b1 = IS40_Overlay8Bit(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, (uint)bottomImg.Palette.Entries.GetLength(0), bottomImg.Palette.Entries, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, topImg.Palette.Entries, xPos, yPos, opacity, transColorIdx, flags);
+			b1 = IS40_Overlay8Bit(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, (uint)bottomImg.Palette.Entries.GetLength(0), Utils.PaletteToRGBQuad(bottomImg.Palette), topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, Utils.PaletteToRGBQuad(topImg.Palette), xPos, yPos, opacity, transColorIdx, flags);
 
 			((Bitmap)bottomImg).UnlockBits(bottomBmpData);
 			((Bitmap)topImg).UnlockBits(topBmpData);
@@ -92,15 +92,15 @@ public partial class ImgSource
             // false, but both images are still unlocked below.
             if (bottomImg.PixelFormat == PixelFormat.Format8bppIndexed)
             {
-                b1 = IS40_Overlay8Bit(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, (uint)bottomImg.Palette.Entries.GetLength(0), bottomImg.Palette.Entries, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, topImg.Palette.Entries, xPos, yPos, opacity, transColorIdx, flags);
+                b1 = IS40_Overlay8Bit(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, (uint)bottomImg.Palette.Entries.GetLength(0), Utils.PaletteToRGBQuad(bottomImg.Palette), topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, Utils.PaletteToRGBQuad(topImg.Palette), xPos, yPos, opacity, transColorIdx, flags);
             }
             else if (bottomImg.PixelFormat == PixelFormat.Format24bppRgb)
             {
-                b1 = IS40_Overlay8BitToRGB(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, topImg.Palette.Entries, xPos, yPos, opacity, transColorIdx, flags);
+                b1 = IS40_Overlay8BitToRGB(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, Utils.PaletteToRGBQuad(topImg.Palette), xPos, yPos, opacity, transColorIdx, flags);
             }
             else if (bottomImg.PixelFormat == PixelFormat.Format32bppArgb)
             {
-                b1 = IS40_Overlay8BitTransIdxOnRGBA(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, topImg.Palette.Entries, xPos, yPos, transColorIdx, flags);
+                b1 = IS40_Overlay8BitTransIdxOnRGBA(bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, Utils.PaletteToRGBQuad(topImg.Palette), xPos, yPos, transColorIdx, flags);
             }
             else
             {
@@ -161,7 +161,7 @@ public partial class ImgSource
                 // same colours; otherwise the result is false and nothing is drawn.
                 if (System.Linq.Enumerable.SequenceEqual(bottomImg.Palette.Entries, topImg.Palette.Entries))
                 {
-                    b = IS40_OverlayImage8BitAlpha( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, xPos, yPos, (uint)topImg.Palette.Entries.GetLength(0),topImg.Palette.Entries, flags);
+                    b = IS40_OverlayImage8BitAlpha( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, xPos, yPos, (uint)topImg.Palette.Entries.GetLength(0),Utils.PaletteToRGBQuad(topImg.Palette), flags);
                 }
                 else
                 {
@@ -172,7 +172,7 @@ public partial class ImgSource
             {
                 // Any bottom format other than 8-bit indexed is passed to the RGB variant, with
                 // the top image's palette used to resolve its indices.
-                b = IS40_OverlayImage8BitAlphaOnRGB( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, topImg.Palette.Entries, xPos, yPos, flags);
+                b = IS40_OverlayImage8BitAlphaOnRGB( bottomPtr, (uint)bottomImg.Width, (uint)bottomImg.Height, bottom_stride, topPtr, (uint)topImg.Width, (uint)topImg.Height, top_stride, Utils.PaletteToRGBQuad(topImg.Palette), xPos, yPos, flags);
             }
 
 			((Bitmap)bottomImg).UnlockBits(bottomBmpData);
@@ -323,7 +323,7 @@ public partial class ImgSource
         }
 
 		// Get the embedded input info
-        public bool GetPAXInputInfo(string appName, string author, byte[] ID)
+        public bool GetPAXInputInfo(System.Text.StringBuilder appName, System.Text.StringBuilder author, byte[] ID)
         {
 		    return IS40_GetPAXInputInfo(appName, author, ID);
         }
@@ -631,7 +631,8 @@ public partial class ImgSource
 
             PCXDIM info = new PCXDIM();
             // The fields of info, including the DPI struct, are filled by reference.
-            IS40_GetPCXDims(om.objManager, ref info.width, ref info.height, ref info.bitDepth, ref info.DPIStruct, flags);
+            info.DPIStruct = new IS4DPIStruct();
+            IS40_GetPCXDims(om.objManager, ref info.width, ref info.height, ref info.bitDepth, info.DPIStruct, flags);
             
             CloseSource(om);
             
@@ -754,7 +755,7 @@ public partial class ImgSource
             GCHandle pinnedPalette = GCHandle.Alloc(_palette, GCHandleType.Pinned);
             IntPtr palette = pinnedPalette.AddrOfPinnedObject();
 
-            UInt32 b = IS40_WritePCX(om.objManager, dataPtr, (uint)img.Width, (uint)img.Height, (uint)Utils.GetImageBitsPP(img), (uint)bmpData.Stride, palette, ref DPIStruct, flags);
+            UInt32 b = IS40_WritePCX(om.objManager, dataPtr, (uint)img.Width, (uint)img.Height, (uint)Utils.GetImageBitsPP(img), (uint)bmpData.Stride, palette, DPIStruct, flags);
 
             // The destination is closed first, then the pin is released and the bitmap unlocked.
             CloseDest(om);
@@ -955,7 +956,8 @@ public partial class ImgSource
 
             // All dimension, transparency and DPI fields are filled by reference in one engine
             // call.
-            IS40_GetPNGDims( om.objManager, ref info.width, ref info.height, ref info.bitDepth, ref info.colorType, ref info.interlaceType, ref info.transIndex, ref info.transRed, ref info.transGreen, ref info.transBlue, ref info.transGray, ref info.DPIStruct, flags);
+            info.DPIStruct = new IS4DPIStruct();
+            IS40_GetPNGDims( om.objManager, ref info.width, ref info.height, ref info.bitDepth, ref info.colorType, ref info.interlaceType, ref info.transIndex, ref info.transRed, ref info.transGreen, ref info.transBlue, ref info.transGray, info.DPIStruct, flags);
 
             CloseSource(om);
 

@@ -246,7 +246,7 @@ namespace ImgSourceLib
             // The pixels stay locked until after this call, so Scan0 remains valid while the
             // library reads from it.
             UInt32 status = IS40_WritePNG(destMgr.objManager, bmPixels, (UInt32)img.Width, (UInt32)img.Height, (UInt32)bmData.Stride,
-                                          (UInt32)Utils.GetImageBitsPP(img), numColors, palPtr, (UInt32)colorType, gammaVal, ref DPIStruct, flags);
+                                          (UInt32)Utils.GetImageBitsPP(img), numColors, palPtr, (UInt32)colorType, gammaVal, DPIStruct, flags);
            
             CloseDest(destMgr);
 
@@ -382,7 +382,8 @@ namespace ImgSourceLib
             UInt32 flags = 0;
             ObjManager srcMgr = OpenFileSource(fileName);
 
-            IS40_GetPSDDims(srcMgr.objManager, ref dims.width, ref dims.height, ref dims.mode, ref dims.DPIStruct, flags);
+            dims.DPIStruct = new IS4DPIStruct();
+            IS40_GetPSDDims(srcMgr.objManager, ref dims.width, ref dims.height, ref dims.mode, dims.DPIStruct, flags);
 
             CloseSource(srcMgr);
 
@@ -394,7 +395,8 @@ namespace ImgSourceLib
             PSDDIM dims = new PSDDIM();
             ObjManager srcMgr = OpenFileSource(fileName);
 
-            IS40_GetPSDDimsEx(srcMgr.objManager, ref dims.width, ref dims.height, ref dims.bitsPerPixel, ref  dims.mode, ref  dims.DPIStruct, flags);
+            dims.DPIStruct = new IS4DPIStruct();
+            IS40_GetPSDDimsEx(srcMgr.objManager, ref dims.width, ref dims.height, ref dims.bitsPerPixel, ref  dims.mode, dims.DPIStruct, flags);
 
             CloseSource(srcMgr);
 
@@ -711,7 +713,7 @@ namespace ImgSourceLib
             IntPtr palPtr = h.AddrOfPinnedObject();
             
             UInt32 status = IS40_WriteTGA(destMgr.objManager, bmPixels, (UInt32)img.Width, (UInt32)img.Height,
-                                          (UInt32)Utils.GetImageBitsPP(img), (UInt32)bmData.Stride, palPtr, ref pDPIStruct, flags);
+                                          (UInt32)Utils.GetImageBitsPP(img), (UInt32)bmData.Stride, palPtr, pDPIStruct, flags);
 
             CloseDest(destMgr);
 
@@ -756,7 +758,8 @@ namespace ImgSourceLib
             ObjManager srcMgr = OpenFileSource(fileName);
             TIFFDIM dims = new TIFFDIM();
 
-            IS40_GetTIFFDims(srcMgr.objManager, pageIndex, ref dims.width, ref dims.height, ref dims.bitDepth, ref dims.DPIStruct, flags);
+            dims.DPIStruct = new IS4DPIStruct();
+            IS40_GetTIFFDims(srcMgr.objManager, pageIndex, ref dims.width, ref dims.height, ref dims.bitDepth, dims.DPIStruct, flags);
 
             CloseSource(srcMgr);
 
@@ -932,7 +935,7 @@ namespace ImgSourceLib
             ObjManager destMgr = OpenFileDest(fileName, append);
             Seek(destMgr, 0, OriginType.AbsolutePosition);
             UInt32 status = IS40_WriteTIFF(destMgr.objManager, bmPixels, (UInt32)img.Width, (UInt32)img.Height, (UInt32)Utils.GetImageBitsPP(img),
-                                           (UInt32)bmData.Stride, palPtr, (UInt32)mode, ref DPIStruct, flags);
+                                           (UInt32)bmData.Stride, palPtr, (UInt32)mode, DPIStruct, flags);
             
             CloseDest(destMgr);
         
@@ -1066,7 +1069,7 @@ namespace ImgSourceLib
             GCHandle h = GCHandle.Alloc(palette, GCHandleType.Pinned);
             palPtr = h.AddrOfPinnedObject();
             Boolean status = IS40_InitializeTIFFWriter_TW(tiffTW.hnd, tiffDim.width, tiffDim.height, 
-                                           tiffDim.bitDepth, palPtr, (UInt32)mode, ref tiffDim.DPIStruct, flags);
+                                           tiffDim.bitDepth, palPtr, (UInt32)mode, tiffDim.DPIStruct, flags);
 
             h.Free();
             return status;

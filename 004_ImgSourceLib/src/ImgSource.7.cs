@@ -790,7 +790,7 @@ namespace ImgSourceLib
             UInt32 srcStride = (UInt32)srcData.Stride;
             UInt32 destStride = (UInt32)destData.Stride;
             // Non-indexed formats have an empty palette, so nColors is 0 for them.
-            Color[] pPal = srcImg.Palette.Entries;
+            RGBQuad[] pPal = Utils.PaletteToRGBQuad(srcImg.Palette);
             UInt32 nColors = (UInt32)srcImg.Palette.Entries.GetLength(0);
             bool bResult = IS40_RotateImage(src, (UInt32)srcImg.Width, (UInt32)srcImg.Height,
                                         (UInt32)Utils.GetImageBytesPP(srcImg),
@@ -860,7 +860,7 @@ namespace ImgSourceLib
             UInt32 destStride = (UInt32)destData.Stride;
             // The palette is passed for indexed formats. For other formats the array is empty and
             // nColors is 0.
-            Color[] pPal = srcImg.Palette.Entries;
+            RGBQuad[] pPal = Utils.PaletteToRGBQuad(srcImg.Palette);
             UInt32 nColors = (UInt32)srcImg.Palette.Entries.GetLength(0);
             UInt32 bytesPerPixel = (UInt32)Utils.GetImageBytesPP(srcImg);
             bool bResult = IS40_ShearImageX(src, (UInt32)srcImg.Width, (UInt32)srcImg.Height,
@@ -890,7 +890,7 @@ namespace ImgSourceLib
             IntPtr dst = destData.Scan0;
             UInt32 srcStride = (UInt32)srcData.Stride;
             UInt32 destStride = (UInt32)destData.Stride;
-            Color[] pPal = srcImg.Palette.Entries;
+            RGBQuad[] pPal = Utils.PaletteToRGBQuad(srcImg.Palette);
             UInt32 nColors = (UInt32)srcImg.Palette.Entries.GetLength(0);
 
             UInt32 bytesPerPixel = (UInt32)Utils.GetImageBytesPP(srcImg);

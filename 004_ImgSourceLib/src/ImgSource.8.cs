@@ -597,7 +597,7 @@ namespace ImgSourceLib
             IntPtr hSrc = tempBits.Scan0;
 
             ret = J2K_WriteJ2K(destMgr.objManager, hSrc, (uint)srcImg.Width, (uint)srcImg.Height, BPP, quality,
-                    numLevels, ref DPI, flags);
+                    numLevels, DPI, flags);
 
             CloseDest(destMgr);
 
@@ -668,7 +668,7 @@ namespace ImgSourceLib
             IntPtr hSrc = tempBits.Scan0;
 
             ret = J2K_WriteJ2KEx(destMgr.objManager, hSrc, (uint)tempImg.Width, (uint)tempImg.Height, BPP * 8, quality,
-                    numLevels, ref DPI, flags);
+                    numLevels, DPI, flags);
 
             CloseDest(destMgr);
 
@@ -697,7 +697,7 @@ namespace ImgSourceLib
             // Passing the fields by ref lets the native call fill the struct directly. If the file
             // can't be read, the fields stay 0.
             J2K_GetJ2KDims(srcMgr.objManager, ref ret.width, ref ret.height, ref ret.pixelBitDepth, 
-                            ref ret.compBitDepth, ref DPI, flags);
+                            ref ret.compBitDepth, DPI, flags);
 
             CloseSource(srcMgr);
 

@@ -127,7 +127,7 @@ namespace ImgSourceLib
 			uint uBitsPerPixel, 
 			uint uColors, 
 			RGBQuad[]    pPal, 
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint uFlags
 			);
 
@@ -173,7 +173,7 @@ namespace ImgSourceLib
 			uint    uInRowStride, 
 			uint    uColors, 
 			IntPtr  pPal,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -774,10 +774,10 @@ namespace ImgSourceLib
 			uint uWidth,  
 			uint uHeight,  
 			uint uRowStride,  
-			Color[]  pPal,  
+			RGBQuad[]  pPal,  
 			Int32 iXPos,  
 			Int32 iYPos,  
-			Color[]  hPal 
+			IntPtr  hPal 
 			);
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_Draw8Bit" )]
@@ -787,10 +787,10 @@ namespace ImgSourceLib
 			uint uWidth, 
 			uint uHeight, 
 			uint uRowStride, 
-			Color[] pPal, 
+			RGBQuad[] pPal, 
 			Int32 iXPos, 
 			Int32 iYPos, 
-			Color[] hPal 
+			IntPtr hPal 
 			);
 
 		/// <summary>
@@ -844,7 +844,7 @@ namespace ImgSourceLib
 			Int32 iYPos, 
 			uint uOutWidth, 
 			uint uOutHeight, 
-			Color[] hPal 
+			IntPtr hPal 
 			);
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_DrawHBITMAPCropped" )]
@@ -857,7 +857,7 @@ namespace ImgSourceLib
 			uint uSrcYStart, 
 			uint uOutWidth, 
 			uint uOutHeight, 
-			Color[] hPal 
+			IntPtr hPal 
 			);
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_DrawLineOn1Bit" )]
@@ -894,7 +894,7 @@ namespace ImgSourceLib
 			uint uRowStride, 
 			Int32   iXPos, 
 			Int32   iYPos, 
-			Color[] hPal 
+			IntPtr hPal 
 			);
 
 
@@ -907,7 +907,7 @@ namespace ImgSourceLib
 			uint uRowStride,  
 			Int32 xPos, 
 			Int32 yPos, 
-			Color[]  hPal 
+			IntPtr  hPal 
 			);
 
 		/// <summary>
@@ -941,7 +941,7 @@ namespace ImgSourceLib
 			uint    uWidth, 
 			uint    uHeight, 
 			uint    uRowStride, 
-			Color[] pPal, 
+			RGBQuad[] pPal, 
 			Int32   iXPos, 
 			Int32   iYPos, 
 			uint    uOutWidth, 
@@ -955,7 +955,7 @@ namespace ImgSourceLib
 			uint    uWidth, 
 			uint    uHeight, 
 			uint    uRowStride,  
-			Color[] pPal,  
+			RGBQuad[] pPal,  
 			Int32   iXPos, 
 			Int32   iYPos, 
 			uint    uOutWidth, 
@@ -2356,7 +2356,7 @@ namespace ImgSourceLib
 		private static extern bool IS40_GetICCProfile( 
 			IntPtr hSource, 
 			uint uTIFFFrameIdx, 
-			IntPtr phICC, 
+			ref IntPtr phICC, 
 			ref uint puICCLen,
 			uint uFlags 
 			);
@@ -2547,7 +2547,7 @@ namespace ImgSourceLib
 			ref uint  puBitDepth,
 			ref uint  puColorSpace, 
 			ref uint  puFlags, 
-			ref IS4DPIStruct pDPIStruct,
+			[In, Out] IS4DPIStruct pDPIStruct,
 			uint      uFlags 
 			);
 
@@ -2563,14 +2563,14 @@ namespace ImgSourceLib
 		private static extern uint IS40_GetJPGInputMarkerCount();
 
 		/// <summary>
-		/// puDataType is passed by value here, unlike GetJPGInputMarker, so no type comes back
-		/// through it.
+		/// puDataType is passed by reference, as in GetJPGInputMarker, so the marker's type comes
+		/// back through it.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetJPGInputMarkerInfo" )]
 		private static extern bool IS40_GetJPGInputMarkerInfo( 
 			uint uIndex, 
 			ref uint puDataLen,  
-			uint puDataType 
+			ref uint puDataType 
 			);
 
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetJPGInputText" )]
@@ -2614,7 +2614,7 @@ namespace ImgSourceLib
 			uint uHeight, 
 			uint uQuality,
 			uint uBitsPerPixel,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint uFlags 
 			);
 
@@ -2879,8 +2879,7 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// Color[] arrays are passed as pointers to System.Drawing.Color values. Their managed
-		/// layout, not a Windows RGBQUAD, is what the native side receives.
+		/// The palettes are RGBQuad arrays, passed as pointers to their Windows RGBQUAD entries.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_Overlay8Bit" )]
 		private static extern bool IS40_Overlay8Bit( 
@@ -2889,12 +2888,12 @@ namespace ImgSourceLib
 			uint    uHeightBottom, 
 			uint    uBottomRowStride, 
 			uint    uBottomPalColors, 
-			Color[] pPalBottom, 
+			RGBQuad[] pPalBottom, 
 			IntPtr  pImageTop, 
 			uint    uWidthTop, 
 			uint    uHeightTop,  
 			uint    uTopRowStride,  
-			Color[]  pPalTop, 
+			RGBQuad[]  pPalTop, 
 			Int32   iXPos, 
 			Int32   iYPos,  
 			double  fOpacity, 
@@ -2912,7 +2911,7 @@ namespace ImgSourceLib
 			uint    uTopWidth, 
 			uint    uTopHeight, 
 			uint    uTopRowStride,  
-			[MarshalAs( UnmanagedType.LPArray ) ] Color[]  pPal, 
+			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[]  pPal, 
 			Int32   iXPos, 
 			Int32   iYPos,  
 			double  fOpacity, 
@@ -2930,7 +2929,7 @@ namespace ImgSourceLib
 			uint uTopImageWidth, 
 			uint uTopImageHeight, 
 			uint uTopRowStride, 
-			[MarshalAs( UnmanagedType.LPArray ) ] Color[] pPalTop, 
+			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[] pPalTop, 
 			Int32 iXPos, 
 			Int32 iYPos, 
 			uint uTransColorIdx, 
@@ -2987,7 +2986,7 @@ namespace ImgSourceLib
 			Int32 iXPos, 
 			Int32 iYPos, 
 			uint uPalColors, 
-			[MarshalAs( UnmanagedType.LPArray ) ] Color[] pPal, 
+			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[] pPal, 
 			uint uFlags 
 			);
 
@@ -3001,7 +3000,7 @@ namespace ImgSourceLib
 			uint uTopWidth, 
 			uint uTopHeight, 
 			uint uTopRowStride, 
-			[MarshalAs( UnmanagedType.LPArray ) ] Color[] pPalTop, 
+			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[] pPalTop, 
 			Int32 iXPos, 
 			Int32 iYPos, 
 			uint uFlags 
@@ -3107,13 +3106,13 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// The output strings are declared as string, which marshal in only. Text written back into
-		/// them does not reach the caller.
+		/// The output strings are StringBuilders, so the text written into them reaches the caller,
+		/// who sizes them.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_GetPAXInputInfo" )]
 		private static extern bool IS40_GetPAXInputInfo( 
-			[MarshalAs( UnmanagedType.LPStr ) ] string pAppName,  
-			[MarshalAs( UnmanagedType.LPStr ) ] string pAuthor, 
+			[MarshalAs( UnmanagedType.LPStr ) ] StringBuilder pAppName,  
+			[MarshalAs( UnmanagedType.LPStr ) ] StringBuilder pAuthor, 
 			[MarshalAs( UnmanagedType.LPArray ) ] byte[]  pID 
 			);
 
@@ -3263,7 +3262,7 @@ namespace ImgSourceLib
 			ref uint puWidth, 
 			ref uint puHeight, 
 			ref uint puBitDepth, 
-			ref IS4DPIStruct pDPI,
+			[In, Out] IS4DPIStruct pDPI,
 			uint uFlags 
 			);
 
@@ -3325,7 +3324,7 @@ namespace ImgSourceLib
 			uint    uBitsPerPixel, 
 			uint    uRowStride, 
 			IntPtr  pPal, 
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -3487,7 +3486,7 @@ namespace ImgSourceLib
 			ref uint  puTransGreen,
 			ref uint  puTransBlue,
 			ref uint  puTransGray, 
-			ref IS4DPIStruct pDPIStruct,
+			[In, Out] IS4DPIStruct pDPIStruct,
 			uint uFlags 
 			);
 
@@ -3537,7 +3536,7 @@ namespace ImgSourceLib
 			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[]      pPal, 
 			uint    uColorType,
 			double fGammaVal,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -3622,7 +3621,7 @@ namespace ImgSourceLib
 			IntPtr  pPal, 
 			uint    uColorType,
 			double fGammaVal,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -3663,7 +3662,7 @@ namespace ImgSourceLib
 			ref uint puWidth, 
 			ref uint puHeight, 
 			ref uint puMode,
-			ref IS4DPIStruct pDPIStruct,
+			[In, Out] IS4DPIStruct pDPIStruct,
 			uint uFlags 
 			);
 
@@ -3674,7 +3673,7 @@ namespace ImgSourceLib
 			ref uint  puHeight, 
 			ref uint  puBitDepth, 
 			ref uint  puMode, 
-			ref IS4DPIStruct pDPIStruct,
+			[In, Out] IS4DPIStruct pDPIStruct,
 			uint uFlags 
 			);
 
@@ -3775,7 +3774,7 @@ namespace ImgSourceLib
 			uint    uBitsPerPixel, 
 			uint    uInRowStride, 
 			IntPtr  pPal,
-			ref IS4DPIStruct pDPIStruct, 
+			[In] IS4DPIStruct pDPIStruct, 
 			uint    uFlags 
 			);
 
@@ -3804,7 +3803,7 @@ namespace ImgSourceLib
 			ref uint  puWidth, 
 			ref uint  puHeight, 
 			ref uint  puBitDepth, 
-			ref IS4DPIStruct pDPIStruct,
+			[In, Out] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -3832,7 +3831,7 @@ namespace ImgSourceLib
 			uint     uBitsPerPixel,
 			[MarshalAs( UnmanagedType.LPArray ) ] RGBQuad[]  pPal, 
 			uint    uCompMode, 
-			ref IS4DPIStruct pDPIStruct, 
+			[In] IS4DPIStruct pDPIStruct, 
 			uint    uFlags 
 			);
 
@@ -3900,7 +3899,7 @@ namespace ImgSourceLib
 			uint     uInRowStride, 
 			IntPtr   pPal, 
 			uint     uCompMode, 
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint	 uFlags 
 			);
 
@@ -3984,7 +3983,7 @@ namespace ImgSourceLib
 			uint    uBitsPerPixel,  
 			IntPtr  pPal,  
 			uint    uCompMode, 
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -4365,7 +4364,7 @@ namespace ImgSourceLib
 			);
 
 		/// <summary>
-		/// Color[] is copied in, and uPalColors must not exceed its length.
+		/// The RGBQuad palette is copied in, and uPalColors must not exceed its length.
 		/// </summary>
 		[DllImport( "_ISource40.dll", EntryPoint="_IS40_RotateImage" )]
 		private static extern bool IS40_RotateImage( 
@@ -4376,7 +4375,7 @@ namespace ImgSourceLib
 			uint uInRowStride, 
 			IntPtr pOut,  
 			uint uOutRowStride, 
-			Color[]                        pPal, 
+			RGBQuad[]                        pPal, 
 			uint						   uPalColors, 
 			double radians, 
 			uint uFlags 
@@ -4410,7 +4409,7 @@ namespace ImgSourceLib
 			uint    uOutRowStride, 
 			uint    clrBack, 
 			bool    bFast, 
-			Color[] pPal, 
+			RGBQuad[] pPal, 
 			uint    uPalColors 
 			);
 
@@ -4426,7 +4425,7 @@ namespace ImgSourceLib
 			uint    uOutRowStride, 
 			uint    clrBack, 
 			bool    bFast, 
-			Color[] pPal, 
+			RGBQuad[] pPal, 
 			uint	uPalColors 
 			);
 
@@ -4613,7 +4612,7 @@ namespace ImgSourceLib
 			uint    BPP,
 			uint    Quality,
 			uint    uNumLevels,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 
@@ -4629,7 +4628,7 @@ namespace ImgSourceLib
 			uint    BPP,
 			double  Quality,
 			uint    uNumLevels,
-			ref IS4DPIStruct pDPIStruct,
+			[In] IS4DPIStruct pDPIStruct,
 			uint    uFlags 
 			);
 		[DllImport("_SAJ2K10.dll", EntryPoint="_SAJ2K_GetJ2KDims")]
@@ -4639,7 +4638,7 @@ namespace ImgSourceLib
 			ref uint  height,
 			ref uint  pixelBitDepth,
 			ref uint  compBitDepth,
-			ref IS4DPIStruct dpiStruct,
+			[In, Out] IS4DPIStruct dpiStruct,
 			uint    flags
 			);
 

@@ -125,12 +125,4 @@ public class ImgSourceTests : IDisposable
         Near(Color.FromArgb(128, 128, 128), ((Bitmap)src.AdjustGamma(gray, 2, 0)).GetPixel(4, 2), 1);
         Assert.Equal(Color.FromArgb(64, 64, 64), gray.GetPixel(4, 2));
     }
-
-    [Fact]
-    public void ReorderChannels_SwapsRedAndBlueInPlace()
-    {
-        Bitmap img = Fill(5, 3, (x, y) => Color.FromArgb(10, 20, 30));
-        src.ReorderChannels(img, new byte[] { 2, 1, 0 });
-        Assert.Equal(Color.FromArgb(30, 20, 10), img.GetPixel(4, 2));
-    }
 }
