@@ -672,6 +672,9 @@ namespace ImgSourceLib
             }
 
             Bitmap destImg = new Bitmap((int)destWidth, (int)destHeight, srcImg.PixelFormat);
+            // An indexed result keeps the source palette, which its indices refer to.
+            if ((destImg.PixelFormat & PixelFormat.Indexed) != 0)
+                destImg.Palette = srcImg.Palette;
 
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
@@ -751,6 +754,9 @@ namespace ImgSourceLib
             // The rotated rows are copied out of the locked buffer into a bitmap GDI+ owns, before
             // the source is unlocked.
             Bitmap destImg = new Bitmap((int)width, (int)height, srcImg.PixelFormat);
+            // An indexed result keeps the source palette, which its indices refer to.
+            if ((destImg.PixelFormat & PixelFormat.Indexed) != 0)
+                destImg.Palette = srcImg.Palette;
             BitmapData destData = destImg.LockBits(new Rectangle(0, 0, (int)width, (int)height),
                                                      ImageLockMode.WriteOnly, destImg.PixelFormat);
             byte[] row = new byte[width * bpcn];
@@ -777,6 +783,9 @@ namespace ImgSourceLib
             GetRotatedPixelSize(srcImg, radians, ref destWidth, ref destHeight);
 
             Bitmap destImg = new Bitmap((int)destWidth, (int)destHeight, srcImg.PixelFormat);
+            // An indexed result keeps the source palette, which its indices refer to.
+            if ((destImg.PixelFormat & PixelFormat.Indexed) != 0)
+                destImg.Palette = srcImg.Palette;
 
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
@@ -850,6 +859,9 @@ namespace ImgSourceLib
             int destWidth = srcImg.Width + Math.Abs(xOffset);
             int destHeight = srcImg.Height;
             Bitmap dest = new Bitmap(destWidth, destHeight, srcImg.PixelFormat);
+            // An indexed result keeps the source palette, which its indices refer to.
+            if ((dest.PixelFormat & PixelFormat.Indexed) != 0)
+                dest.Palette = srcImg.Palette;
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                          ImageLockMode.ReadWrite, srcImg.PixelFormat);
             BitmapData destData = dest.LockBits(new Rectangle(0, 0, destWidth, destHeight),
@@ -882,6 +894,9 @@ namespace ImgSourceLib
             int destHeight = srcImg.Height + Math.Abs(yOffset);
             int destWidth = srcImg.Width;
             Bitmap dest = new Bitmap(destWidth, destHeight, srcImg.PixelFormat);
+            // An indexed result keeps the source palette, which its indices refer to.
+            if ((dest.PixelFormat & PixelFormat.Indexed) != 0)
+                dest.Palette = srcImg.Palette;
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                          ImageLockMode.ReadWrite, srcImg.PixelFormat);
             BitmapData destData = dest.LockBits(new Rectangle(0, 0, destWidth, destHeight),

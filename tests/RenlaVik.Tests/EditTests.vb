@@ -92,6 +92,17 @@ Public Class EditTests
         End Using
     End Sub
 
+    ' The pixels of the top-left 80x40 that are dark enough to be text.
+    Private Shared Function DarkPixels(ByVal b As Bitmap) As Integer
+        Dim dark As Integer = 0
+        For x As Integer = 0 To 79
+            For y As Integer = 0 To 39
+                If b.GetPixel(x, y).R < 100 Then dark += 1
+            Next
+        Next
+        Return dark
+    End Function
+
     <Fact>
     Public Sub TextToolTextIsInTheSavedImage()
         Using f As frmEdit = OpenEditor("t.png", ImageFormat.Png, Color.White)
@@ -102,12 +113,7 @@ Public Class EditTests
             f.btnApply.PerformClick()
             f.btnSave.PerformClick()
             Dim b As Bitmap = Load(Path.Combine(dir, "t.png"))
-            Dim dark As Integer = 0
-            For x As Integer = 0 To 79
-                For y As Integer = 0 To 39
-                    If b.GetPixel(x, y).R < 100 Then dark += 1
-                Next
-            Next
+            Dim dark As Integer = DarkPixels(b)
             Assert.True(dark > 100, dark.ToString())
         End Using
     End Sub
@@ -119,12 +125,7 @@ Public Class EditTests
             t.Text = "HH"
             Graphics.FromImage(b).Clear(Color.White)
             t.pnlText.DrawToBitmap(b, New Rectangle(0, 0, b.Width, b.Height))
-            Dim dark As Integer = 0
-            For x As Integer = 0 To 79
-                For y As Integer = 0 To 39
-                    If b.GetPixel(x, y).R < 100 Then dark += 1
-                Next
-            Next
+            Dim dark As Integer = DarkPixels(b)
             Assert.True(dark > 100, dark.ToString())
         End Using
     End Sub
