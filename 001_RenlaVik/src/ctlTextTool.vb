@@ -13,8 +13,6 @@ Public Class ctlTextTool
     Private trmCursorCycle As Integer = 0
     Private kNewLine As String = Environment.NewLine
 
-    Private LastDrawnSelStart As Integer = 0
-    Private LastDrawnSelLength As Integer = 0
     Private MouseDrag As Boolean = False
     Private dragStart, dragEnd As Integer
 
@@ -315,7 +313,6 @@ Public Class ctlTextTool
             End If
             ToMeasure &= kNewLine
         End While
-        LastDrawnSelStart = Start : LastDrawnSelLength = Length
     End Sub
     Private Sub FillReversibleRectangle(ByVal x As Integer, ByVal y As Integer, _
                                         ByVal w As Integer, ByVal h As Integer, _

@@ -387,17 +387,7 @@ namespace ImgSourceLib
             {
                 // The rows are padded to 4 bytes; each is copied into a bitmap GDI+ owns, at its
                 // stride, and the native buffer is freed.
-                int stride = (int)Utils.GetStride(width * 3);
-                image = new Bitmap((int)width, (int)height, PixelFormat.Format24bppRgb);
-                BitmapData bData = image.LockBits(new Rectangle(0, 0, image.Width, image.Height), ImageLockMode.WriteOnly, image.PixelFormat);
-                byte[] row = new byte[stride];
-                for (int y = 0; y < height; y++)
-                {
-                    Marshal.Copy(new IntPtr(buffer.ToInt64() + (long)y * stride), row, 0, stride);
-                    Marshal.Copy(row, 0, new IntPtr(bData.Scan0.ToInt64() + (long)y * bData.Stride), (int)width * 3);
-                }
-                image.UnlockBits(bData);
-                Marshal.FreeHGlobal(buffer);
+                image = CopyToBitmap(buffer, width, height, Utils.GetStride(width * 3), PixelFormat.Format24bppRgb);
                 // The native buffer stores R,G,B while GDI+ keeps B,G,R.
                 ReorderChannels(image, new byte[] { 2, 1, 0 });
             }
