@@ -63,7 +63,7 @@ Public Class cThumbnail
         If m_intMaxThumbnailWidth = 0 Then Exit Sub
         If IsNothing(srcImg) Then Exit Sub
 
-        Dim intImgRatio As Double = srcImg.Height / srcImg.Width
+        Dim dblImgRatio As Double = srcImg.Height / srcImg.Width
 
         If srcImg.Height >= srcImg.Width Then
             '
@@ -72,7 +72,7 @@ Public Class cThumbnail
             Dim newHeight As Integer = Me.m_intMaxThumbnailHeight
             ' The Double is rounded on assignment to Integer. Example: a source 200 wide and 300
             ' high with a maximum height of 50 gives ratio 1.5 and width 33.
-            Dim newWidth As Integer = newHeight / intImgRatio
+            Dim newWidth As Integer = newHeight / dblImgRatio
             '
             ' Mantiene le info sulla nuova altezza e larghezza
             '
@@ -87,7 +87,7 @@ Public Class cThumbnail
             '
             ' Determina la nuova altezza
             '
-            Dim newHeight As Integer = intImgRatio * Me.m_intMaxThumbnailHeight
+            Dim newHeight As Integer = dblImgRatio * Me.m_intMaxThumbnailHeight
             '
             ' Mantiene le info sulla nuova altezza e larghezza
             '
