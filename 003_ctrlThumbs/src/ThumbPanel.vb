@@ -668,8 +668,8 @@ Public Class ThumbPanel
             g.Dispose()
         Else
             ' Example: 600 wide and 1200 high becomes 128 by 256.
-            Dim ww As Integer = (StoredImgW * img.Width) / img.Height
-            Dim hh As Integer = StoredImgW
+            Dim ww As Integer = (StoredImgH * img.Width) / img.Height
+            Dim hh As Integer = StoredImgH
             newImg = New Bitmap(ww, hh)
             g = g.FromImage(newImg)
             g.Clear(Color.White)
