@@ -570,8 +570,7 @@ Public Class ThumbPanel
             ' Per tutte le miniature tranne la prima
             ' 
             If I > 0 Then
-                Dim newLocation As Point = GetRelativePosition(I - 1)
-                pnlThumbs(I).Location = newLocation
+                pnlThumbs(I).Location = GetRelativePosition(I - 1)
             End If
             '
             ' Sposta l'etichetta
