@@ -349,7 +349,7 @@ Public Class Composite_Print_Pro
         End If
         'Put the blocks on right places so there
         'will be enough space for lables
-        Dim y1, y2 As Integer
+        Dim rows1, rows2 As Integer
         Dim repeat As Boolean = True
         Dim X1, X2, X3, X4 As Double
         Dim Block1, Block2 As LayoutBlock
@@ -360,12 +360,12 @@ Public Class Composite_Print_Pro
             For i = 0 To layout.LayoutSet.Count - 1
                 Block1 = layout.LayoutSet(i)
                 'Find the number of lines 
-                y1 = (Block1.ImageNumber - 1) \ Block1.ImagesPerLine + 1
+                rows1 = (Block1.ImageNumber - 1) \ Block1.ImagesPerLine + 1
                 Dim y11, y12 As Double
                 y11 = Block1.Y
                 ' The block height counts one label strip per row. Rows are rounded up: 5 images
                 ' at 2 per line give (5 - 1) \ 2 + 1 = 3 rows.
-                y12 = y11 + y1 * (Block1.RectangleHeight + lblHeight)
+                y12 = y11 + rows1 * (Block1.RectangleHeight + lblHeight)
                 X1 = Block1.X
                 X2 = X1 + Block1.ImagesPerLine * Block1.RectangleWidth
 
@@ -374,11 +374,11 @@ Public Class Composite_Print_Pro
                     If i = j Then Continue For
                     Block2 = layout.LayoutSet(j)
                     'Find the number of lines 
-                    y2 = (Block2.ImageNumber - 1) \ Block2.ImagesPerLine + 1
+                    rows2 = (Block2.ImageNumber - 1) \ Block2.ImagesPerLine + 1
 
                     Dim y21, y22 As Double
                     y21 = Block2.Y
-                    y22 = y21 + y2 * (Block2.RectangleHeight + lblHeight)
+                    y22 = y21 + rows2 * (Block2.RectangleHeight + lblHeight)
                     X3 = Block2.X
                     X4 = X3 + Block2.ImagesPerLine * Block2.RectangleWidth
                     'Check if the 2 blocks intersects
@@ -489,11 +489,11 @@ Public Class Composite_Print_Pro
         ' Rows are rounded up and the last row stops at ImageNumber cells, so 5 images at 2 per line
         ' give rows of 2, 2 and 1.
         Dim rows As Integer = (data.ImageNumber - 1) \ data.ImagesPerLine + 1
-        Dim i, j, I2 As Integer
+        Dim i, j, cellIndex As Integer
         For i = 0 To rows - 1
             For j = 0 To columns - 1
-                I2 = i * columns + j
-                If I2 >= data.ImageNumber Then Exit For
+                cellIndex = i * columns + j
+                If cellIndex >= data.ImageNumber Then Exit For
 
                 ' Rows step by cell height plus PadY plus lblHeight, leaving a caption strip under
                 ' each cell.
@@ -740,37 +740,37 @@ Public Class Composite_Print_Pro
             selection.RectangleWidth = PageW
             selection.RectangleHeight = PageH
         End If
-        Dim lbl, img, x, y As Double
+        Dim cellH, cellW, x, y As Double
         ' The row pitch adds lblHeight under each cell, so captions never overlap the next row.
-        lbl = selection.RectangleHeight
-        img = selection.RectangleWidth
+        cellH = selection.RectangleHeight
+        cellW = selection.RectangleWidth
         x = 0
         y = 0
-        Dim newLine As Integer = 0
+        Dim pageNr As Integer = 0
 
         'Layout parameters
         Dim I, j, k As Integer
 
         For I = 0 To ImgList.Count - 1
             'Calculate the place for the image
-            Dim mRect As RectangleF = New RectangleF(x * (img + PadX), y * (lbl + PadY + lblHeight), img, lbl)
+            Dim mRect As RectangleF = New RectangleF(x * (cellW + PadX), y * (cellH + PadY + lblHeight), cellW, cellH)
 
             ' x and y count cells, not inches. With an 8.5 inch page and 4 inch cells, x = 1 fits
             ' (4 + 4 <= 8.5) and x = 2 wraps (12 > 8.5).
             x += 1
-            If x * (img + PadX) + img > PageW Then
+            If x * (cellW + PadX) + cellW > PageW Then
                 x = 0
                 y += 1
             End If
             layBounds.Add(mRect)
             ' imgPageNr records the page each image lands on. The drawing loop below starts a new
             ' bitmap when this number increases.
-            imgPageNr.Add(newLine)
+            imgPageNr.Add(pageNr)
             ' When the next row would pass the page bottom, y restarts at 0 and the page number
             ' advances. Each page therefore reuses the same coordinates.
-            If y * (lbl + PadY + lblHeight) + lbl > PageH Then
+            If y * (cellH + PadY + lblHeight) + cellH > PageH Then
                 y = 0
-                newLine += 1
+                pageNr += 1
             End If
         Next
 
@@ -1403,38 +1403,38 @@ Public Class Composite_Print_Pro
                 selection.RectangleHeight = PageH
             End If
 
-            Dim lbl, img, x, y As Double
-            lbl = selection.RectangleHeight
-            img = selection.RectangleWidth
+            Dim cellH, cellW, x, y As Double
+            cellH = selection.RectangleHeight
+            cellW = selection.RectangleWidth
             x = 0
             y = 0
-            Dim statusCode As Boolean = False
+            Dim pageFilled As Boolean = False
 
             'Layout parameters
             Dim j As Integer
             For j = 0 To ImgList.Count - 1
                 'Calculate the place for the image
-                Dim mRect As RectangleF = New RectangleF(x * (img + PadX), _
-                                                         y * (lbl + PadY + lblHeight), _
-                                                         img, lbl)
+                Dim mRect As RectangleF = New RectangleF(x * (cellW + PadX), _
+                                                         y * (cellH + PadY + lblHeight), _
+                                                         cellW, cellH)
                 layBounds.Add(mRect)
 
                 x += 1
-                If x * (img + PadX) + img > PageW Then
+                If x * (cellW + PadX) + cellW > PageW Then
                     x = 0
                     y += 1
                 End If
-                If y * (lbl + PadY + lblHeight) + lbl > PageH Then
+                If y * (cellH + PadY + lblHeight) + cellH > PageH Then
                     'Store the layout
                     y = 0
                     ' layOnPage is set at the first page overflow: the number of images that fit
                     ' on one page.
-                    If Not statusCode Then layOnPage = j + 1
-                    statusCode = True
+                    If Not pageFilled Then layOnPage = j + 1
+                    pageFilled = True
                 End If
             Next
             'Should never append ?
-            If Not statusCode Then
+            If Not pageFilled Then
                 ' Every image fits on a single page.
                 layOnPage = ImgList.Count
             End If
