@@ -49,11 +49,11 @@ Partial Class Composite_Print_Pro
     Friend WithEvents mnuResizeMode As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents tlbFont As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NearestNeighborToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents LanczosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents BicubicToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents BilinearToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BoxToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TriangleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MitchellToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents BellToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -63,7 +63,7 @@ Partial Class Composite_Print_Pro
     Friend WithEvents Cubic1ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Cubic2ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AreaAverageReductionOnlyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents AreaAverageRecutionOnlyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AreaAverageFastReductionOnlyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SincToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HermiteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HanningToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -96,12 +96,12 @@ Partial Class Composite_Print_Pro
         Me.tlbInch = New System.Windows.Forms.ToolStripMenuItem()
         Me.tlbViewMode = New System.Windows.Forms.ToolStripSplitButton()
         Me.mnuResizeMode = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.NearestNeighborToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MitchellToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.LanczosToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BicubicToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BilinearToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem8 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.BoxToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.TriangleToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BellToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BSplineToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -110,7 +110,7 @@ Partial Class Composite_Print_Pro
         Me.Cubic1ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.Cubic2ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.AreaAverageReductionOnlyToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.AreaAverageRecutionOnlyToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AreaAverageFastReductionOnlyToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.SincToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HermiteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HanningToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -262,16 +262,16 @@ Partial Class Composite_Print_Pro
         '
         'mnuResizeMode
         '
-        Me.mnuResizeMode.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.MitchellToolStripMenuItem, Me.LanczosToolStripMenuItem, Me.BicubicToolStripMenuItem, Me.BilinearToolStripMenuItem, Me.ToolStripMenuItem8, Me.TriangleToolStripMenuItem, Me.BellToolStripMenuItem, Me.BSplineToolStripMenuItem, Me.GaussianToolStripMenuItem, Me.HammingToolStripMenuItem, Me.Cubic1ToolStripMenuItem, Me.Cubic2ToolStripMenuItem, Me.AreaAverageReductionOnlyToolStripMenuItem, Me.AreaAverageRecutionOnlyToolStripMenuItem, Me.SincToolStripMenuItem, Me.HermiteToolStripMenuItem, Me.HanningToolStripMenuItem, Me.CatromToolStripMenuItem})
+        Me.mnuResizeMode.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NearestNeighborToolStripMenuItem, Me.MitchellToolStripMenuItem, Me.LanczosToolStripMenuItem, Me.BicubicToolStripMenuItem, Me.BilinearToolStripMenuItem, Me.BoxToolStripMenuItem, Me.TriangleToolStripMenuItem, Me.BellToolStripMenuItem, Me.BSplineToolStripMenuItem, Me.GaussianToolStripMenuItem, Me.HammingToolStripMenuItem, Me.Cubic1ToolStripMenuItem, Me.Cubic2ToolStripMenuItem, Me.AreaAverageReductionOnlyToolStripMenuItem, Me.AreaAverageFastReductionOnlyToolStripMenuItem, Me.SincToolStripMenuItem, Me.HermiteToolStripMenuItem, Me.HanningToolStripMenuItem, Me.CatromToolStripMenuItem})
         Me.mnuResizeMode.Name = "mnuResizeMode"
         Me.mnuResizeMode.Size = New System.Drawing.Size(152, 22)
         Me.mnuResizeMode.Text = "Resize Mode"
         '
-        'ToolStripMenuItem1
+        'NearestNeighborToolStripMenuItem
         '
-        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(252, 22)
-        Me.ToolStripMenuItem1.Text = "Nearest Neighbor"
+        Me.NearestNeighborToolStripMenuItem.Name = "NearestNeighborToolStripMenuItem"
+        Me.NearestNeighborToolStripMenuItem.Size = New System.Drawing.Size(252, 22)
+        Me.NearestNeighborToolStripMenuItem.Text = "Nearest Neighbor"
         '
         'MitchellToolStripMenuItem
         '
@@ -299,11 +299,11 @@ Partial Class Composite_Print_Pro
         Me.BilinearToolStripMenuItem.Size = New System.Drawing.Size(252, 22)
         Me.BilinearToolStripMenuItem.Text = "Bilinear"
         '
-        'ToolStripMenuItem8
+        'BoxToolStripMenuItem
         '
-        Me.ToolStripMenuItem8.Name = "ToolStripMenuItem8"
-        Me.ToolStripMenuItem8.Size = New System.Drawing.Size(252, 22)
-        Me.ToolStripMenuItem8.Text = "Box"
+        Me.BoxToolStripMenuItem.Name = "BoxToolStripMenuItem"
+        Me.BoxToolStripMenuItem.Size = New System.Drawing.Size(252, 22)
+        Me.BoxToolStripMenuItem.Text = "Box"
         '
         'TriangleToolStripMenuItem
         '
@@ -354,12 +354,12 @@ Partial Class Composite_Print_Pro
         Me.AreaAverageReductionOnlyToolStripMenuItem.Text = "Area average reduction only"
         Me.AreaAverageReductionOnlyToolStripMenuItem.Visible = False
         '
-        'AreaAverageRecutionOnlyToolStripMenuItem
+        'AreaAverageFastReductionOnlyToolStripMenuItem
         '
-        Me.AreaAverageRecutionOnlyToolStripMenuItem.Name = "AreaAverageRecutionOnlyToolStripMenuItem"
-        Me.AreaAverageRecutionOnlyToolStripMenuItem.Size = New System.Drawing.Size(252, 22)
-        Me.AreaAverageRecutionOnlyToolStripMenuItem.Text = "Area average (fast) reduction only"
-        Me.AreaAverageRecutionOnlyToolStripMenuItem.Visible = False
+        Me.AreaAverageFastReductionOnlyToolStripMenuItem.Name = "AreaAverageFastReductionOnlyToolStripMenuItem"
+        Me.AreaAverageFastReductionOnlyToolStripMenuItem.Size = New System.Drawing.Size(252, 22)
+        Me.AreaAverageFastReductionOnlyToolStripMenuItem.Text = "Area average (fast) reduction only"
+        Me.AreaAverageFastReductionOnlyToolStripMenuItem.Visible = False
         '
         'SincToolStripMenuItem
         '
