@@ -238,7 +238,7 @@ Public Class Composite_Print_Pro
             For Each item In Layouts(index)
                 ' Composite items are added first, so a composite item's drop-down index equals
                 ' its index in Layouts(index). Generate uses that index directly.
-                tlbLayout.DropDownItems.Add(XName(item))
+                tlbLayout.DropDownItems.Add(CompositeLayoutName(item))
             Next
             tlbLayout.DropDownItems.Add(New System.Windows.Forms.ToolStripSeparator)
         End If
@@ -251,7 +251,7 @@ Public Class Composite_Print_Pro
         'Add here all simple layouts 
         Dim i As Integer
         For i = 0 To Layouts("s").Count - 1
-            tlbLayout.DropDownItems.Add(SName(Layouts("s")(i).SimpleLayout))
+            tlbLayout.DropDownItems.Add(SimpleLayoutName(Layouts("s")(i).SimpleLayout))
             ' The Tag holds the index into Layouts("s"). Generate passes it to SelectLayout for
             ' simple layouts.
             tlbLayout.DropDownItems(tlbLayout.DropDownItems.Count - 1).Tag = i
@@ -261,7 +261,7 @@ Public Class Composite_Print_Pro
     ''' Builds names like "(2)3.5x5(1)5x7" from each block's count and size. In cm, 3.5 inches shows
     ''' as 8.9.
     ''' </summary>
-    Private Function XName(ByVal x As LayoutDataStruct) As String
+    Private Function CompositeLayoutName(ByVal x As LayoutDataStruct) As String
         Dim name As String = Nothing
 
         Dim item As LayoutBlock
@@ -278,7 +278,7 @@ Public Class Composite_Print_Pro
     ''' Gives, for example, "4x6 Images", or "10.2x15.2 Images" in cm. The trailing " Images" is
     ''' what Generate uses to recognize simple layouts.
     ''' </summary>
-    Private Function SName(ByVal x As SimpleLayoutBlock) As String
+    Private Function SimpleLayoutName(ByVal x As SimpleLayoutBlock) As String
         Dim strWid As String = String.Format("{0:0.#}", x.RectangleWidth * UnitFactor)
         Dim strHei As String = String.Format("{0:0.#}", x.RectangleHeight * UnitFactor)
 
