@@ -81,7 +81,7 @@ Public Class Composite_Print_Pro
                         ' inches.
                         UnitFactor = kUnitFactorCM
                     Else
-                        UnitFactor = 1
+                        UnitFactor = kUnitFactorInch
                     End If
 
                     'Zoom
@@ -1855,7 +1855,7 @@ Public Class Composite_Print_Pro
     Private DPIY As Double = 50
 
     Private ZoomFactor As Double = 1
-    Private UnitFactor As Double = 1
+    Private UnitFactor As Double = kUnitFactorInch
     Private SelectedPageSize As String = "8x11"
     ''' <summary>
     ''' The Layouts key that holds the simple grid layouts.
