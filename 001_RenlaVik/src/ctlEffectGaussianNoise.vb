@@ -20,10 +20,7 @@ Public Class ctlEffectGaussianNoise
         Call RaiseParamsChanged()
     End Sub
 
-    ''' <summary>
-    ''' This handler is wired to nudMean despite its name.
-    ''' </summary>
-    Private Sub nudThreshold_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudMean.ValueChanged
+    Private Sub nudMean_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudMean.ValueChanged
         Call RaiseParamsChanged()
     End Sub
 

@@ -9,33 +9,33 @@ Public Class ctlEffectSoftFocus
     ''' Each track bar and spinner pair share one range (1–20, 0–100, 0–200), so copying either way
     ''' stays in range.
     ''' </summary>
-    Private Sub tbarBrigthness_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarBlurRadius.Scroll
+    Private Sub tbarBlurRadius_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarBlurRadius.Scroll
         ' Setting the spinner raises its ValueChanged, which reports the change.
         nudBlurRadius.Value = tbarBlurRadius.Value
     End Sub
 
 
-    Private Sub tbarContrast_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarEffectStrength.Scroll
+    Private Sub tbarEffectStrength_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarEffectStrength.Scroll
         nudEffectStrength.Value = tbarEffectStrength.Value
     End Sub
 
-    Private Sub tbarGamma_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarBrightness.Scroll
+    Private Sub tbarBrightness_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbarBrightness.Scroll
         nudBrightness.Value = tbarBrightness.Value
         RaiseParamsChanged()
     End Sub
 
-    Private Sub nudGamma_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudBrightness.ValueChanged
+    Private Sub nudBrightness_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudBrightness.ValueChanged
         ' Scroll fires only on user input, so this assignment does not bounce back.
         tbarBrightness.Value = nudBrightness.Value
         RaiseParamsChanged()
     End Sub
 
-    Private Sub nudBrightness_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudBlurRadius.ValueChanged
+    Private Sub nudBlurRadius_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudBlurRadius.ValueChanged
         tbarBlurRadius.Value = nudBlurRadius.Value
         RaiseParamsChanged()
     End Sub
 
-    Private Sub nudContrast_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudEffectStrength.ValueChanged
+    Private Sub nudEffectStrength_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudEffectStrength.ValueChanged
         tbarEffectStrength.Value = nudEffectStrength.Value
         RaiseParamsChanged()
     End Sub
