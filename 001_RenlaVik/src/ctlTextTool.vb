@@ -241,9 +241,9 @@ Public Class ctlTextTool
         Dim sText As String = txtText.Text
         Dim ToPrint As String = sText.Substring(Start, Length)
         Dim ToMeasure As String = sText.Substring(0, Start)
-        Dim AlsoRemeasure As String = sText.Substring(Start)
-        Dim iNewLine As Integer, LnsUp As Integer, LeftFloat As Integer
-        Dim AlsoWidth As Integer
+        Dim ToRemeasure As String = sText.Substring(Start)
+        Dim iNewLine As Integer, LnsUp As Integer, SelWidth As Integer
+        Dim SelLeft As Integer
         '#### Measure lines up ####
         With ToMeasure
             iNewLine = .LastIndexOf(kNewLine)
@@ -254,10 +254,10 @@ Public Class ctlTextTool
             End If
             '#### Initialize last line stuff ####
             If iNewLine = .Length - kNewLine.Length And iNewLine >= 0 Then
-                AlsoWidth = 0
+                SelLeft = 0
             Else
                 If iNewLine >= 0 Then ToMeasure = .Substring(iNewLine + kNewLine.Length)
-                AlsoWidth = MeasureStringWidth(gr, ToMeasure, TextFont)
+                SelLeft = MeasureStringWidth(gr, ToMeasure, TextFont)
                 If iNewLine < 0 Then
                     iNewLine = 0
                 Else
@@ -267,10 +267,10 @@ Public Class ctlTextTool
                 ' ToMeasure becomes the text up to the end of this line, so the heights measured
                 ' below count the lines above it too.
                 If NextNewLine < 0 Then
-                    LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine), TextFont)
+                    SelWidth = MeasureStringWidth(gr, sText.Substring(iNewLine), TextFont)
                     ToMeasure = sText
                 Else
-                    LeftFloat = MeasureStringWidth(gr, sText.Substring(iNewLine, _
+                    SelWidth = MeasureStringWidth(gr, sText.Substring(iNewLine, _
                                 NextNewLine - iNewLine), TextFont)
                     ToMeasure = sText.Substring(0, NextNewLine)
                 End If
@@ -283,28 +283,28 @@ Public Class ctlTextTool
             Dim DrawString As String = ToPrint.Substring(0, iNewLine)
             ToMeasure &= DrawString
             Dim LnsUpAfter As Integer = MeasureStringHeight(gr, ToMeasure, TextFont)
-            LeftFloat = MeasureStringWidth(gr, DrawString, TextFont)
+            SelWidth = MeasureStringWidth(gr, DrawString, TextFont)
             Dim LineHeight As Integer = CInt(LnsUpAfter - LnsUp)
             If Align = HorizontalAlignment.Center OrElse Align = HorizontalAlignment.Right Then
-                iNewLine = AlsoRemeasure.IndexOf(kNewLine)
-                If iNewLine < 0 Then iNewLine = AlsoRemeasure.Length
+                iNewLine = ToRemeasure.IndexOf(kNewLine)
+                If iNewLine < 0 Then iNewLine = ToRemeasure.Length
                 If Align = HorizontalAlignment.Center Then
-                    AlsoWidth += (pnlText.Width - _
-                                MeasureStringWidth(gr, AlsoRemeasure.Substring(0, iNewLine), _
-                                TextFont) - AlsoWidth) / 2
+                    SelLeft += (pnlText.Width - _
+                                MeasureStringWidth(gr, ToRemeasure.Substring(0, iNewLine), _
+                                TextFont) - SelLeft) / 2
                 ElseIf Align = HorizontalAlignment.Right Then
-                    AlsoWidth = pnlText.Width - MeasureStringWidth(gr, AlsoRemeasure.Substring(0, _
+                    SelLeft = pnlText.Width - MeasureStringWidth(gr, ToRemeasure.Substring(0, _
                                 iNewLine), TextFont)
                 End If
-                If iNewLine + kNewLine.Length <= AlsoRemeasure.Length Then _
-                    AlsoRemeasure = AlsoRemeasure.Substring(iNewLine + kNewLine.Length)
+                If iNewLine + kNewLine.Length <= ToRemeasure.Length Then _
+                    ToRemeasure = ToRemeasure.Substring(iNewLine + kNewLine.Length)
             End If
             ' Passes False so the highlight can still be erased in txtText_Leave after focus has
             ' moved away.
-            FillReversibleRectangle(CInt(AlsoWidth), CInt(LnsUp), CInt(LeftFloat), LineHeight, False)
+            FillReversibleRectangle(CInt(SelLeft), CInt(LnsUp), CInt(SelWidth), LineHeight, False)
             ' Every line of the selection after the first starts at column 0.
-            LeftFloat = 0
-            AlsoWidth = 0
+            SelWidth = 0
+            SelLeft = 0
             LnsUp = LnsUpAfter
             If iNewLine + kNewLine.Length < ToPrint.Length Then
                 ToPrint = ToPrint.Substring(iNewLine + kNewLine.Length)
@@ -383,9 +383,9 @@ Public Class ctlTextTool
                     gr.Dispose()
                     Return DoneMeasure.Length
                 ElseIf TextAlignment = HorizontalAlignment.Center Then
-                    Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
+                    Dim LineWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
                     For I As Integer = LineToMeasure.Length To 0 Step -1
-                        If (pnlText.Width - FilmWidth) / 2 + MeasureStringWidth(gr, _
+                        If (pnlText.Width - LineWidth) / 2 + MeasureStringWidth(gr, _
                                 LineToMeasure.Substring(0, I), TextFont) <= pnt.X Then
                             gr.Dispose()
                             Return DoneMeasure.Length + I
@@ -394,11 +394,11 @@ Public Class ctlTextTool
                     gr.Dispose()
                     Return DoneMeasure.Length
                 Else
-                    Dim FilmWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
+                    Dim LineWidth As Integer = CInt(MeasureStringWidth(gr, LineToMeasure, TextFont))
                     ' For right-aligned text the scan goes forward, and the character just before
                     ' the first prefix that passes pnt.X is returned.
                     For I As Integer = 1 To LineToMeasure.Length
-                        If pnlText.Width - FilmWidth + MeasureStringWidth(gr, LineToMeasure. _
+                        If pnlText.Width - LineWidth + MeasureStringWidth(gr, LineToMeasure. _
                                             Substring(0, I), TextFont) > pnt.X Then
                             gr.Dispose()
                             Return DoneMeasure.Length + I - 1
