@@ -55,7 +55,7 @@ Module Globals
         If NumPrinters > 0 Then
             Application.Run(New frmMain)
         Else 'If there is no printer installed exit the application with a message.  
-            Result = MessageBox.Show(New frmAbout(), (Message), (Caption), DirectCast(Buttons, System.Windows.Forms.MessageBoxButtons), MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+            Result = MessageBox.Show(New frmAbout(), Message, Caption, DirectCast(Buttons, System.Windows.Forms.MessageBoxButtons), MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             If (Result = DialogResult.OK) Then
                 Application.Exit()
             End If

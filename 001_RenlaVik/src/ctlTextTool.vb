@@ -284,7 +284,7 @@ Public Class ctlTextTool
             ToMeasure &= DrawString
             Dim LnsUpAfter As Integer = MeasureStringHeight(gr, ToMeasure, TextFont)
             SelWidth = MeasureStringWidth(gr, DrawString, TextFont)
-            Dim LineHeight As Integer = CInt(LnsUpAfter - LnsUp)
+            Dim LineHeight As Integer = LnsUpAfter - LnsUp
             If Align = HorizontalAlignment.Center OrElse Align = HorizontalAlignment.Right Then
                 iNewLine = ToRemeasure.IndexOf(kNewLine)
                 If iNewLine < 0 Then iNewLine = ToRemeasure.Length
@@ -301,7 +301,7 @@ Public Class ctlTextTool
             End If
             ' Passes False so the highlight can still be erased in txtText_Leave after focus has
             ' moved away.
-            FillReversibleRectangle(CInt(SelLeft), CInt(LnsUp), CInt(SelWidth), LineHeight, False)
+            FillReversibleRectangle(SelLeft, LnsUp, SelWidth, LineHeight, False)
             ' Every line of the selection after the first starts at column 0.
             SelWidth = 0
             SelLeft = 0
