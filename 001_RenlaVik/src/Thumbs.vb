@@ -418,21 +418,21 @@ Public Class Thumbs
 
                 Dim X As Single = Img.Width
                 Dim Y As Single = Img.Height
-                Dim k As Single, j As Single
+                Dim FitWidth As Single, FitHeight As Single
                 ' Fits the image inside the box while keeping its aspect ratio. Example: 4000x3000
                 ' gives 256x192, and 3000x4000 gives 192x256.
                 If ((ThumbsW / ThumbsH) <= (X / Y)) Then
-                    k = ThumbsW
-                    j = ThumbsW / X * Y
+                    FitWidth = ThumbsW
+                    FitHeight = ThumbsW / X * Y
                 Else
-                    j = ThumbsH
-                    k = ThumbsH * X / Y
+                    FitHeight = ThumbsH
+                    FitWidth = ThumbsH * X / Y
                 End If
 
-                Dim Bmp As New System.Drawing.Bitmap(CInt(k), CInt(j), System.Drawing.Imaging.PixelFormat.Format32bppRgb)
+                Dim Bmp As New System.Drawing.Bitmap(CInt(FitWidth), CInt(FitHeight), System.Drawing.Imaging.PixelFormat.Format32bppRgb)
 
                 Dim Gx As Graphics = System.Drawing.Graphics.FromImage(Bmp)
-                Gx.DrawImage(Img, 0, 0, k, j)
+                Gx.DrawImage(Img, 0, 0, FitWidth, FitHeight)
                 Gx.Dispose()
                 Dim jgpEncoder As ImageCodecInfo = GetEncoderInfo("jpeg")
                 Dim myEncoderParameters As New EncoderParameters(1)
