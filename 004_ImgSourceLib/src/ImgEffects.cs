@@ -3417,12 +3417,12 @@ namespace ImgSourceLib
             InitAutoEffects(img,PixelFormat.Format32bppArgb);
             byte[] output;
 			
-            // The blur reads imgCurrent, but the returned buffer is written only into bb, so
+            // The blur reads imgCurrent, but the returned buffer is written only into blurred, so
             // imgCurrent still holds the sharp image for the blend below.
             Blur3(ref imgCurrent, radius,out output);
-            Bitmap bb=new Bitmap(imgCurrent.Width,imgCurrent.Height,PixelFormat.Format32bppArgb);
-            ChangeBrightness(ref bb,1.0+brightness/100f,output);
-            Blend(ref imgCurrent, bb, (float)(strength/100f));
+            Bitmap blurred=new Bitmap(imgCurrent.Width,imgCurrent.Height,PixelFormat.Format32bppArgb);
+            ChangeBrightness(ref blurred,1.0+brightness/100f,output);
+            Blend(ref imgCurrent, blurred, (float)(strength/100f));
             return imgCurrent;
         }
 

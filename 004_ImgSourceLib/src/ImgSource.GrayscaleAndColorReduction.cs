@@ -152,8 +152,8 @@ namespace ImgSourceLib
             // The palette buffer is sized for the 8bpp maximum of 256 entries. It is pinned so the
             // GC cannot move it while native code writes into it.
             RGBQuad[] rgbPalette = new RGBQuad[256];
-            GCHandle mydata = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
-            IntPtr hrgbPalette = mydata.AddrOfPinnedObject();
+            GCHandle palHandle = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
+            IntPtr hrgbPalette = palHandle.AddrOfPinnedObject();
 
             uint actualNrColors = 0; 
 
@@ -183,7 +183,7 @@ namespace ImgSourceLib
 
             // The handle is freed once the native call has returned. The array is still used
             // afterwards as an ordinary managed array.
-            mydata.Free();
+            palHandle.Free();
 
             dst.UnlockBits(dstData);
             ((Bitmap)src).UnlockBits(srcData);
@@ -280,8 +280,8 @@ namespace ImgSourceLib
             // A 256-entry buffer is filled by native code. All 256 entries go into the palette,
             // even when nrColors is smaller.
             RGBQuad[] rgbPalette = new RGBQuad[256];
-            GCHandle mydata = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
-            IntPtr hrgbPalette = mydata.AddrOfPinnedObject();
+            GCHandle palHandle = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
+            IntPtr hrgbPalette = palHandle.AddrOfPinnedObject();
 
             bool bRet = IS40_RGBTo8BitBestFit(hSrc, (uint)dst.Width, (uint)dst.Height,
                                        (uint)srcData.Stride, hDst, (uint)dstData.Stride,
@@ -289,7 +289,7 @@ namespace ImgSourceLib
 
             // The handle is freed before the array is read back, which is fine because the call
             // has already returned.
-            mydata.Free();
+            palHandle.Free();
 
             dst.UnlockBits(dstData);
             ((Bitmap)src).UnlockBits(srcData);
@@ -324,8 +324,8 @@ namespace ImgSourceLib
 
             // Same palette handling as RGBTo8BitBestFit.
             RGBQuad[] rgbPalette = new RGBQuad[256];
-            GCHandle mydata = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
-            IntPtr hrgbPalette = mydata.AddrOfPinnedObject();
+            GCHandle palHandle = GCHandle.Alloc(rgbPalette, GCHandleType.Pinned);
+            IntPtr hrgbPalette = palHandle.AddrOfPinnedObject();
 
             // ditherStyle and ditherErrorMax are forwarded unchecked.
             bool bRet = IS40_RGBTo8BitDithered(hSrc, (uint)dst.Width, (uint)dst.Height,
@@ -333,7 +333,7 @@ namespace ImgSourceLib
                                               nrColors, hrgbPalette, ditherStyle, 
                                               ditherErrorMax, flags);
 
-            mydata.Free();
+            palHandle.Free();
 
             dst.UnlockBits(dstData);
             ((Bitmap)src).UnlockBits(srcData);

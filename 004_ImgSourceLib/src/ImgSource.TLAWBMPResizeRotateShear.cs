@@ -689,10 +689,10 @@ namespace ImgSourceLib
             UInt32 destStride = (UInt32)destData.Stride;
 
             UInt32 chnNr = (UInt32)Utils.GetImageChannelsNr(srcImg);
-            UInt32 bpcn = (UInt32)Utils.GetImageBytesPP(srcImg);
+            UInt32 bytesPP = (UInt32)Utils.GetImageBytesPP(srcImg);
 
             // A different flag value is passed when pixels exceed 4 bytes.
-            if (bpcn > 4)
+            if (bytesPP > 4)
                 flags = 9;
             else
                 flags = 0;
@@ -736,13 +736,13 @@ namespace ImgSourceLib
             if ((stride % 4) != 0)
                 stride = stride + (4 - (stride % 4));
 
-            UInt32 bpcn = (UInt32)Utils.GetImageBytesPP(srcImg);
+            UInt32 bytesPP = (UInt32)Utils.GetImageBytesPP(srcImg);
 
             BitmapData srcData = ((Bitmap)srcImg).LockBits(new Rectangle(0, 0, srcImg.Width, srcImg.Height),
                                                           ImageLockMode.ReadWrite, srcImg.PixelFormat);
             IntPtr src = srcData.Scan0;
             // The same pixel-size rule for flags is applied as in QuickRotateImage.
-            if (bpcn > 4)
+            if (bytesPP > 4)
                 flags = 9;
             else
                 flags = 0;
@@ -759,7 +759,7 @@ namespace ImgSourceLib
                 destImg.Palette = srcImg.Palette;
             BitmapData destData = destImg.LockBits(new Rectangle(0, 0, (int)width, (int)height),
                                                      ImageLockMode.WriteOnly, destImg.PixelFormat);
-            byte[] row = new byte[width * bpcn];
+            byte[] row = new byte[width * bytesPP];
             for (int y = 0; y < height; y++)
             {
                 Marshal.Copy(new IntPtr(src.ToInt64() + (long)y * stride), row, 0, row.Length);
