@@ -857,7 +857,7 @@ namespace ImgSourceLib
         {
             InplaceProcessData inplaceProcessData;
             Bitmap img = new Bitmap((int)width, (int)height, PixelFormat.Format24bppRgb);
-            InplacePreprocessImage((Image) img, out inplaceProcessData);
+            InplacePreprocessImage(img, out inplaceProcessData);
 
             bool res = ISE40_GenerateColoredNoise(inplaceProcessData.hSrc, 
                 (uint)img.Width, (uint)img.Height, inplaceProcessData.inStride,
@@ -1482,7 +1482,7 @@ namespace ImgSourceLib
             Bitmap dimg = null;
             // At 4 bytes per pixel the row length is already a multiple of 4, so this alignment
             // leaves it unchanged.
-            uint outStride =(uint) (outWidth * inplaceProcessData.BPP);
+            uint outStride = outWidth * inplaceProcessData.BPP;
             // align on 32 bit boundary
             unchecked 
             {  
@@ -1512,7 +1512,7 @@ namespace ImgSourceLib
         {
             InplaceProcessData inplaceProcessData;
             Bitmap img = new Bitmap((int)width, (int)height, PixelFormat.Format8bppIndexed);
-            InplacePreprocessImage((Image) img, out inplaceProcessData);
+            InplacePreprocessImage(img, out inplaceProcessData);
             bool res = ISE40_GenerateHugoNoise(inplaceProcessData.hSrc, 
                 (uint) img.Width, (uint) img.Height, 
                 inplaceProcessData.inStride, 
@@ -1524,7 +1524,7 @@ namespace ImgSourceLib
         {
             InplaceProcessData inplaceProcessData;
             Bitmap img = new Bitmap((int)width, (int)height, PixelFormat.Format8bppIndexed);
-            InplacePreprocessImage((Image) img, out inplaceProcessData);
+            InplacePreprocessImage(img, out inplaceProcessData);
             bool res = ISE40_GeneratePerlinNoise(inplaceProcessData.hSrc, 
                 (uint) img.Width, (uint) img.Height, 
                 inplaceProcessData.inStride, scale);
@@ -3422,7 +3422,7 @@ namespace ImgSourceLib
             Blur3(ref imgCurrent, radius,out output);
             Bitmap blurred=new Bitmap(imgCurrent.Width,imgCurrent.Height,PixelFormat.Format32bppArgb);
             ChangeBrightness(ref blurred,1.0+brightness/100f,output);
-            Blend(ref imgCurrent, blurred, (float)(strength/100f));
+            Blend(ref imgCurrent, blurred, strength/100f);
             return imgCurrent;
         }
 

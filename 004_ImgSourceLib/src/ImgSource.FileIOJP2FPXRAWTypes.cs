@@ -526,7 +526,7 @@ namespace ImgSourceLib
                     // This is applied to every format, not only 16-bit-per-channel ones, so it
                     // must leave 8-bit data unchanged.
                     Limit16BpcData(tempBmp);
-                    tempImg = (Image)tempBmp;
+                    tempImg = tempBmp;
                 }
                 catch
                 {
@@ -581,7 +581,7 @@ namespace ImgSourceLib
 
             // The data is copied into a new Bitmap so the locked buffer belongs to an image owned
             // here; the clone itself is not disposed.
-            tempImg = (Image)new Bitmap(srcImg);
+            tempImg = new Bitmap(srcImg);
             BitmapData tempBits = ((Bitmap)tempImg).LockBits(new Rectangle(0, 0, tempImg.Width, tempImg.Height),
                                                                ImageLockMode.ReadWrite, tempImg.PixelFormat);
             IntPtr hSrc = tempBits.Scan0;
@@ -802,7 +802,7 @@ namespace ImgSourceLib
                         RGBASwapMatrix[3] = 3;
                         ReorderChannels(tempBmp, RGBASwapMatrix);
                     }
-                    tempImg = (Image)tempBmp;
+                    tempImg = tempBmp;
                 }
                 catch
                 {
@@ -981,10 +981,9 @@ namespace ImgSourceLib
 						// The 24-bit raw buffer is read starting 40 bytes past the returned
 						// pointer, so the pixel rows begin after that many bytes of leading data.
 						// ToInt32 limits this to addresses that fit in 32 bits.
-						int Uiretur=hDst.ToInt32()+40;
-					    IntPtr hRAWret = (IntPtr)Uiretur;
+					    IntPtr hRAWret = (IntPtr)(hDst.ToInt32()+40);
 		                tempBMP = new Bitmap((int)W, (int)H, (int)stride, format, hRAWret);
-					    tempImg = (Image)tempBMP;
+					    tempImg = tempBMP;
 		                // tempImg is the same object as tempBMP, so this test is always false and
 		                // the bitmap is never disposed here; it stays alive as the returned image.
 		                if (tempBMP != tempImg)
@@ -1010,7 +1009,7 @@ namespace ImgSourceLib
 		
 		                Limit16BpcData(tempBMP);
 		
-		                tempImg = (Image)tempBMP;
+		                tempImg = tempBMP;
 		                if (tempBMP != tempImg)
 		                {
 		                    tempBMP.Dispose();

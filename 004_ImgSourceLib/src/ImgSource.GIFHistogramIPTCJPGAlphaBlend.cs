@@ -118,7 +118,7 @@ public partial class ImgSource
 		{
 			uint flags = 0;
 			
-			Image	  pImg = (Image)srcImg;
+			Image	  pImg = srcImg;
 			InplaceProcessData ProcessData;
 			InplacePreprocessImage(pImg, out ProcessData);
 			Boolean bRet = IS40_BrightnessHistogramEqualizeImage(ProcessData.hSrc, (uint)srcImg.Width, (uint)srcImg.Height, ProcessData.BPP, ProcessData.inStride, loThreshold, hiThreshold, flags);
@@ -129,7 +129,7 @@ public partial class ImgSource
 
 		public Image BrightnessHistogramStretchImage(Image srcImg, double lowLimit, double highLimit, uint midPoint, uint flags)
 		{
-			Image	  pImg = (Image)srcImg;
+			Image	  pImg = srcImg;
 			InplaceProcessData ProcessData;
 			InplacePreprocessImage(pImg, out ProcessData);
 			Boolean bRet = IS40_BrightnessHistogramStretchImage(ProcessData.hSrc,(uint)srcImg.Width, (uint)srcImg.Height, ProcessData.BPP, ProcessData.inStride, lowLimit, highLimit, midPoint, flags);
@@ -671,14 +671,14 @@ public partial class ImgSource
 					{
 						chanMap =new byte[3];
 						chanMap [0] = 2; chanMap[1] = 1; chanMap[2] = 0; 
-						ReorderChannels( img as Image, chanMap);
+						ReorderChannels( img, chanMap);
 					}
 					else 
 						if(img.PixelFormat == PixelFormat.Format32bppArgb)
 					{
 						chanMap = new byte[4];
 						chanMap [0] = 2; chanMap[1] = 1; chanMap[2] = 0; chanMap[3] = 3;
-						ReorderChannels( img as Image, chanMap);
+						ReorderChannels( img, chanMap);
 					}
 					else
 					{
@@ -751,14 +751,14 @@ public partial class ImgSource
 			{
 				chanMap1 =new byte[3];
 				chanMap1 [0] = 2; chanMap1[1] = 1; chanMap1[2] = 0; 
-				ReorderChannels( img as Image, chanMap1);
+				ReorderChannels( img, chanMap1);
 			}
 			else 
 				if(img.PixelFormat == PixelFormat.Format32bppArgb)
 			{
 				chanMap1 = new byte[4];
 				chanMap1 [0] = 2; chanMap1[1] = 1; chanMap1[2] = 0; chanMap1[3] = 3;
-				ReorderChannels( img as Image, chanMap1);
+				ReorderChannels( img, chanMap1);
 			}
 			
 
@@ -813,7 +813,7 @@ public partial class ImgSource
 				{
 					pImg = null;
 				}
-				return pImg as Image;
+				return pImg;
 			}
 			return null;
 		}
@@ -844,7 +844,7 @@ public partial class ImgSource
 				{
 					pImg = null;
 				}
-				return pImg as Image;
+				return pImg;
 			}
 			return null;
 		}

@@ -476,7 +476,7 @@ public partial class ImgSource
                     // The palette the engine wrote into the pinned array during the read is set on
                     // the wrapper, so that the copy takes its colours from it.
                     img.Palette = Utils.RGBQuadToPalette(_palette);
-                    bmp2 = new Bitmap((Image)img);
+                    bmp2 = new Bitmap(img);
                     img.Dispose();
 			    }
 			    catch
@@ -560,14 +560,14 @@ public partial class ImgSource
 
             // PCD data is always 24 bpp, so each row is 3 bytes per pixel padded to 4; e.g. width
             // 5 gives 15, padded to 16.
-            dib_stride = (UInt32)(3 * width);
+            dib_stride = 3 * width;
             if (( dib_stride %4) != 0 ) { dib_stride = dib_stride + (4 - (dib_stride % 4)); }
 
             _pixFormat = System.Drawing.Imaging.PixelFormat.Format24bppRgb;
             try
             {
                 img = new Bitmap((int)width, (int)height, (int)dib_stride, _pixFormat, data);
-                bmp2 = new Bitmap((Image)img); 
+                bmp2 = new Bitmap(img); 
 
                 img.Dispose();
             }
@@ -600,14 +600,14 @@ public partial class ImgSource
             IntPtr data = IS40_ReadPCDIndex(om.objManager, ref width, ref height, index, flags);
 
             // Same 24 bpp row padding as ReadPCD; width 5 gives 15 bytes, padded to 16.
-            dib_stride = (UInt32)(3 * width);
+            dib_stride = 3 * width;
             if ((dib_stride % 4) != 0) { dib_stride = dib_stride + (4 - (dib_stride % 4)); }
 
             _pixFormat = System.Drawing.Imaging.PixelFormat.Format24bppRgb;
             try
             {
                 img = new Bitmap((int)width, (int)height, (int)dib_stride, _pixFormat, data);
-                bmp2 = new Bitmap((Image)img); 
+                bmp2 = new Bitmap(img); 
 
                 img.Dispose();
             }
@@ -719,7 +719,7 @@ public partial class ImgSource
                 {
                     img = new Bitmap((int)width, (int)height, (int)dib_stride, _pixFormat, data);
                     img.Palette = Utils.RGBQuadToPalette(_palette);
-                    bmp2 = new Bitmap((Image)img);
+                    bmp2 = new Bitmap(img);
                     img.Dispose();
 
                 }
@@ -743,7 +743,7 @@ public partial class ImgSource
         // Write PCX
         public UInt32 WritePCX(string fileName, Image img, ref IS4DPIStruct DPIStruct, bool append, uint flags)
         {
-            BitmapData bmpData = ((Bitmap)img).LockBits(new Rectangle(0, 0, (int)img.Width, (int)img.Height), ImageLockMode.ReadOnly, img.PixelFormat);
+            BitmapData bmpData = ((Bitmap)img).LockBits(new Rectangle(0, 0, img.Width, img.Height), ImageLockMode.ReadOnly, img.PixelFormat);
             IntPtr dataPtr = bmpData.Scan0;
 
             ObjManager om = OpenFileDest(fileName, append);

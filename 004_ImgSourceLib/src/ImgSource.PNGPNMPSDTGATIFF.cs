@@ -131,7 +131,7 @@ namespace ImgSourceLib
 
             // The palette array must stay pinned until this call returns, because the library
             // fills it through palPtr.
-            buffer = IS40_ReadPNG(srcMgr.objManager, ref width, ref height, (UInt32)bitsPerPixel, palPtr, flags);
+            buffer = IS40_ReadPNG(srcMgr.objManager, ref width, ref height, bitsPerPixel, palPtr, flags);
 
             h.Free();
 
@@ -140,7 +140,7 @@ namespace ImgSourceLib
                 UInt32 bytesWidth = 0;
                 // Rows are padded to a 4-byte stride; for example 10 pixels at 24bpp give 30
                 // bytes, padded to 32, and 10 pixels at 1bpp give 2 bytes, padded to 4.
-                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
+                bytesWidth = (width * bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));
@@ -289,12 +289,12 @@ namespace ImgSourceLib
 
             ObjManager srcMgr = OpenFileSource(fileName);
 
-            buffer = IS40_ReadPNM(srcMgr.objManager, ref width, ref height, (UInt32)bitsPerPixel, flags);
+            buffer = IS40_ReadPNM(srcMgr.objManager, ref width, ref height, bitsPerPixel, flags);
 
             if (buffer != IntPtr.Zero)
             {
                 UInt32 bytesWidth = 0;
-                bytesWidth = (width * (UInt32)bitsPerPixel + 7) / 8;
+                bytesWidth = (width * bitsPerPixel + 7) / 8;
                 if (((bytesWidth) % 4) != 0)
                 {
                     bytesWidth = bytesWidth + (4 - ((bytesWidth) % 4));

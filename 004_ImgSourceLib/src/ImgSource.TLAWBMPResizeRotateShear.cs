@@ -65,7 +65,7 @@ namespace ImgSourceLib
                 // A failed bitmap build is reported as null rather than an exception.
                 return null;
             }
-            return (Image)cloneBmp;
+            return cloneBmp;
         }
 
         public bool SetTIFFPage_TR(HDTIFFTR tiffTR, UInt32 frameIdx)
@@ -222,13 +222,13 @@ namespace ImgSourceLib
                 }
                 Marshal.FreeHGlobal(hModBuf);
                 CloseSource(objMng);
-                return (Image)bmp;
+                return bmp;
             }
             bmp = null;
 
             CloseSource(objMng);
 
-            return (Image)bmp;
+            return bmp;
         }
 
         // WBMP Functions -----------------------------------------------------------------
@@ -290,7 +290,7 @@ namespace ImgSourceLib
             Marshal.FreeHGlobal(hModBuf);
             CloseSource(objMng);
 
-            return (Image)bmp;
+            return bmp;
         }
 
         public UInt32
