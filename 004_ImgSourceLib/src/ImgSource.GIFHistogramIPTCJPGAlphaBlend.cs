@@ -144,7 +144,7 @@ public partial class ImgSource
 		public int[] GetBrightnessHistogram(Image srcImg, uint flags)
 		{
 			int [] pHistogram;
-			if ( flags == 9 )
+			if ( flags == (uint)HistogramStretchMode.BitPerPixelIs16 )
 				pHistogram = new int[256 * 256];
 			else
 				pHistogram = new int[256 * 1];
@@ -172,7 +172,7 @@ public partial class ImgSource
 			uint channels = ProcessData.BPP;
 			if ( channels > 4 ) 
 				channels = channels / 2;
-			if ( flags == 9 )
+			if ( flags == (uint)HistogramStretchMode.BitPerPixelIs16 )
 				pHistogram = new int[channels, 256 * 256];
 			else
 				pHistogram = new int[channels, 256];

@@ -693,7 +693,7 @@ namespace ImgSourceLib
 
             // A different flag value is passed when pixels exceed 4 bytes.
             if (bytesPP > 4)
-                flags = 9;
+                flags = (UInt32)ChannelsEnum.BitPerPixelIs16;
             else
                 flags = 0;
 
@@ -743,7 +743,7 @@ namespace ImgSourceLib
             IntPtr src = srcData.Scan0;
             // The same pixel-size rule for flags is applied as in QuickRotateImage.
             if (bytesPP > 4)
-                flags = 9;
+                flags = (UInt32)ChannelsEnum.BitPerPixelIs16;
             else
                 flags = 0;
 
