@@ -3158,7 +3158,7 @@ namespace ImgSourceLib
         /// <summary>
         /// Sums the R, G and B histograms into one, so a single table stretches all three channels
         /// alike and keeps the colour balance. pixelsCount stays at the pixel count, not three
-        /// times it, so the clip percentage at line 3076 is measured against the pixel count while
+        /// times it, so the clip percentage in ClipHistogram is measured against the pixel count while
         /// the summed buckets hold three times as many entries.
         /// </summary>
         private Histogram BuildMonochromaticHistogram()
