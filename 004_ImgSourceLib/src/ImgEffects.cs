@@ -801,8 +801,7 @@ namespace ImgSourceLib
                 definition,
                 flags);
 
-            img = PostprocessImage(res,processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image DuotoneImage(Image img, Color clr, uint flags)
@@ -848,8 +847,7 @@ namespace ImgSourceLib
                 processData.hDst, processData.outStride,
                 blurAmount, sharpAmount, clarity, mode);
 
-            img = PostprocessImage(res, processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image GenerateColoredNoise(uint width, uint height, 
@@ -1024,8 +1022,7 @@ namespace ImgSourceLib
                 processData.hDst,
                 mode, filterFirst, dark);
 
-            img = PostprocessImage(res,processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image SolarizeImage(Image img, uint flags)
@@ -1059,8 +1056,7 @@ namespace ImgSourceLib
                 processData.outStride,
                 size, filter, mode);
 
-            img = PostprocessImage(res,processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image TintGrayscale(Image img, Color clrTint, uint flags )
@@ -1103,8 +1099,7 @@ namespace ImgSourceLib
                 processData.outStride,
                 blur, flags);
 
-            img = PostprocessImage(res,processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image AdaptiveUnsharpMask(Image img, uint filterSize, 
@@ -1320,8 +1315,7 @@ namespace ImgSourceLib
                 filterSize,
                 mean, stdDeviation, 
                 k0, k1, k2, k3, (uint) flags);
-            img = PostprocessImage(res, processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image MaximumFilter(Image img, uint filterSize, ChannelsEnum flags)
@@ -1665,8 +1659,7 @@ namespace ImgSourceLib
                 (uint) img.Width, (uint) img.Height, processData.inStride, 
                 processData.hDst, processData.outStride, processData.BPP, 
                 angle, distance, length, (int) style);
-            img = PostprocessImage(res, processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image PushImage(Image img,
@@ -1680,8 +1673,7 @@ namespace ImgSourceLib
                 processData.inStride,
                 processData.hDst,
                 ref to, ref from, flags);
-            img = PostprocessImage(res, processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         public Image ShadeBevelEdge(Image img, uint bevelSize, double leftPct, double topPct,
@@ -2006,8 +1998,7 @@ namespace ImgSourceLib
                 (uint)img.Width, (uint)img.Height, processData.inStride,
                 processData.hDst, processData.outStride, processData.BPP,
                 mode, (uint) clrBack.ToArgb());
-            img = PostprocessImage(res, processData);
-            return img;
+            return PostprocessImage(res, processData);
         }
 
         private void ClearAllTransforms()
@@ -3397,12 +3388,10 @@ namespace ImgSourceLib
                 for(int y=0;y<src.Height;y++)
                     greycloopbody(G, src.Width, y, power2, power);
 
-                Image res;
 				
                 float [] f = Blur_anisotropic(image, src.Width, src.Height, G, amplitude, dl, da,
                     gauss_prec, fast_approx);
-                res = ArrayToImage(f, src.Width, src.Height);
-                return res;
+                return ArrayToImage(f, src.Width, src.Height);
             }
             return null;
         }

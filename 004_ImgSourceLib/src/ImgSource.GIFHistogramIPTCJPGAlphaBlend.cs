@@ -327,7 +327,7 @@ public partial class ImgSource
 			bool bRet = IS40_ReadIconFrames(objMan.objManager, ref retVal);
 			CloseSource( objMan );
 			if (!bRet)
-				return retVal = 0;
+				return 0;
 			return retVal;
 		}
 

@@ -46,9 +46,7 @@ namespace ImgSourceLib
 
             if (getStatus)
             {
-                ColorPalette colorPal;
-                colorPal = Utils.RGBQuadToPalette(palette);
-                return colorPal;
+                return Utils.RGBQuadToPalette(palette);
             }
             else
                 return null;
