@@ -90,7 +90,7 @@ Public Class frmMain
     ''' LoadThumbSettings runs before its values are applied to the panel. LoadSettings runs before
     ''' the menu checks, DefPath and DefProfile are read.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Call Trialware()
 
