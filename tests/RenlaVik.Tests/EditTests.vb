@@ -2,6 +2,10 @@ Imports System.Drawing.Imaging
 Imports System.Reflection
 Imports RenlaVik
 
+' Mono's WinForms and libgdiplus corrupt the heap (in their pango text measuring) when forms are
+' made on two threads at once, so xunit must not run the test classes on parallel threads.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class EditTests
     Implements IDisposable
 
