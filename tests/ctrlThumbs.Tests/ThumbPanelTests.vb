@@ -1,3 +1,7 @@
+' Mono's WinForms and libgdiplus corrupt the heap (in their pango text measuring) when controls are
+' made on two threads at once, so xunit must not run the test classes on parallel threads.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ThumbPanelTests
 
     Private Shared Function ThumbPositions(panel As ctrlThumbs.ThumbPanel) As List(Of Point)
